@@ -1,0 +1,592 @@
+<Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
+Partial Class TextLayoutForm
+    Inherits System.Windows.Forms.Form
+#Region "Windows フォーム デザイナで生成されたコード "
+
+	''' <summary>
+	''' Field initializers, including the Excel creation above, run right after this base call and
+	''' before InitializeComponent.
+	''' </summary>
+	<System.Diagnostics.DebuggerNonUserCode()> Public Sub New()
+		MyBase.New()
+
+		'この呼び出しは、Windows フォーム デザイナで必要です。
+		InitializeComponent()
+	End Sub
+	'フォームがコンポーネントの一覧をクリーンアップするために dispose をオーバーライドします。
+	<System.Diagnostics.DebuggerNonUserCode()> Protected Overloads Overrides Sub Dispose(ByVal Disposing As Boolean)
+		' Contained components are released only on an explicit Dispose, not from the finalizer
+		' path. The base Dispose runs in both cases.
+		If Disposing Then
+			If Not components Is Nothing Then
+				components.Dispose()
+			End If
+		End If
+		MyBase.Dispose(Disposing)
+
+	End Sub
+	'Windows フォーム デザイナで必要です。
+	Private components As System.ComponentModel.IContainer
+	Public ToolTip1 As System.Windows.Forms.ToolTip
+
+    Public WithEvents Text4 As System.Windows.Forms.TextBox
+    Public WithEvents Text3 As System.Windows.Forms.TextBox
+    Public WithEvents Command2 As System.Windows.Forms.Button
+    Public WithEvents Text2 As System.Windows.Forms.TextBox
+    Public WithEvents Text1 As System.Windows.Forms.TextBox
+    Public WithEvents List1 As System.Windows.Forms.ListBox
+    Public WithEvents Command1 As System.Windows.Forms.Button
+    Public WithEvents Label11 As System.Windows.Forms.Label
+    Public WithEvents Label10 As System.Windows.Forms.Label
+    Public WithEvents Label12 As System.Windows.Forms.Label
+    Public WithEvents Label9 As System.Windows.Forms.Label
+    Public WithEvents Label8 As System.Windows.Forms.Label
+    Public WithEvents Label4 As System.Windows.Forms.Label
+    Public WithEvents Label3 As System.Windows.Forms.Label
+    Public WithEvents Label2 As System.Windows.Forms.Label
+    Public WithEvents Label1 As System.Windows.Forms.Label
+    ''' <summary>
+    ''' Drive1, Dir1 and File1 are the VB6 compatibility list boxes. They are the reason the program
+    ''' references Microsoft.VisualBasic.Compatibility.
+    ''' </summary>
+    Public WithEvents Drive1 As Microsoft.VisualBasic.Compatibility.VB6.DriveListBox
+    Public WithEvents Dir1 As Microsoft.VisualBasic.Compatibility.VB6.DirListBox
+    Public WithEvents File1 As Microsoft.VisualBasic.Compatibility.VB6.FileListBox
+    Public WithEvents Label5 As System.Windows.Forms.Label
+    Public WithEvents Label6 As System.Windows.Forms.Label
+    Public WithEvents Label7 As System.Windows.Forms.Label
+    Public WithEvents CheckBox1 As System.Windows.Forms.CheckBox
+    Public WithEvents Label56 As System.Windows.Forms.Label
+    Public WithEvents Label57 As System.Windows.Forms.Label
+    Public WithEvents Label55 As System.Windows.Forms.Label
+    Public WithEvents Label54 As System.Windows.Forms.Label
+    Public WithEvents Label13 As System.Windows.Forms.Label
+    Public WithEvents Label14 As System.Windows.Forms.Label
+#End Region
+    ''' <summary>
+    ''' This field is Public, so other forms can set it as well as this one.
+    ''' </summary>
+    Public GBLINCANCELFLAG As Boolean
+    ''' <summary>
+    ''' The Excel process is started here, as a field initializer, so it runs on every construction
+    ''' of this form, after MyBase.New and before InitializeComponent. If CreateObject cannot create
+    ''' Excel.Application, it throws and the form is never built. xlApp and the fields below are
+    ''' late-bound Object, so every Excel member call is resolved at run time.
+    ''' </summary>
+    Dim xlApp As Object = CreateObject("Excel.Application")
+    ''' <summary>
+    ''' This holds the Workbooks collection of the same Excel instance. It must be declared after
+    ''' xlApp, because field initializers run in textual order and xlApp must already be set when
+    ''' this line runs.
+    ''' </summary>
+    Dim xlBook As Object = xlApp.Workbooks
+    ''' <summary>
+    ''' This stays Nothing until a worksheet is assigned. Any member call on it before then fails at
+    ''' run time.
+    ''' </summary>
+    Dim xlSheet As Object = Nothing
+    Dim _shape As Object
+    Dim _excelVersion As Single
+
+    ''' <summary>
+    ''' Late binding gives no access to the Excel enumerations, so the numeric values Excel expects
+    ''' are declared here by hand. For example, XLCENTER is passed where Excel wants xlCenter,
+    ''' -4108.
+    ''' </summary>
+    Public Const XLBOTTOM As Integer = -4107
+    Public Const XLCENTER As Integer = -4108
+    Public Const XLLEFT As Integer = -4131
+    Public Const XLRIGHT As Integer = -4152
+    Public Const XLTOP As Integer = -4160
+    Public Const XLUPWARD As Integer = -4171
+    Public Const XLDOWNWARD As Integer = -4170
+    Public Const XLVERTICAL As Integer = -4166
+    Public Const XLHORIZONTAL As Integer = -4128
+    Public Const XLDISTRIBUTED As Integer = -4117
+    Public Const XLFREEFLOATING As Integer = 3
+    Public Const XLEDGETOP As Integer = 8
+    Public Const XLEDGELEFT As Integer = 7
+    Public Const XLEDGEBOTTOM As Integer = 9
+    Public Const XLEDGERIGHT As Integer = 10
+    Public Const XLTORIGHT As Integer = -4161
+    Public Const XLDOWN As Integer = -4121
+    Public Const XLGENERAL As Integer = 1
+    ''' <summary>
+    ''' This has the same value, 7, as XLEDGELEFT. They belong to different Excel enumerations, so
+    ''' only the argument position decides which meaning Excel applies.
+    ''' </summary>
+    Public Const XLCENTERACROSSSELECTION As Integer = 7
+    Public Const XLJUSTIFY As Integer = -4130
+    Public Const XLNONE As Integer = -4142
+    Public Const XLDIAGONALUP As Integer = 6
+    Public Const XLDIAGONALDOWN As Integer = 5
+    ''' <summary>
+    ''' These three are Excel phonetic character types for reading guides. Excel takes the number
+    ''' only, so each must keep its exact value.
+    ''' </summary>
+    Public Const XLKATAKANAHALF As Integer = 0
+    Public Const XLKATAKANA As Integer = 1
+    Public Const XLMEDIUM As Integer = -4138
+    Public Const XLHIRAGANA As Integer = 2
+
+    ''' <summary>
+    ''' XLLASTCELL also sizes _fieldValues and LineWeightStrings as 0 to XLLASTCELL - 1, which gives
+    ''' 11 slots. Changing this value resizes both arrays.
+    ''' </summary>
+    Public Const XLLASTCELL As Integer = 11
+
+    Private CANCELMEMO As Short
+    Private SHNAME As String
+    Private ProgressMarks As String
+    Private _overwriteWarning As String
+    Private KEISW As Short
+    Private _listIndex As Short
+    Private _selectedSheetCount As Short
+    Private NAKANUKI As Short
+    Private _extensions(2) As String
+    ''' <summary>
+    ''' VB array bounds are inclusive upper indices, so this holds 1000 entries, 0 to 999. Values
+    ''' are Short, so each must fit in -32768 to 32767.
+    ''' </summary>
+    Private _sheetIndices(999) As Short
+    Private _versionTag As String
+    Private CutLayerCount As Short
+    Private CurrentIndex As Short
+    Private ScratchShort As Short
+    Private PreviousWidth As Single
+    Private CharAdvance As Single
+    Private _scratchOne As Single
+    Private _scratchTwo As Single
+    Private Angle As Single
+    Private _lookupKey As String
+    Private CurrentLine As String
+    Private GALL As String
+    Private _fieldValues(XLLASTCELL - 1) As String
+    Private _fieldCount As Short
+    Private _commaPosition As Short
+    Private _outputTypeCount As Short
+    Private ENDM As Short
+    Private _progressCounter As Short
+    Private _displayText As String
+    ''' <summary>
+    ''' XWIDE, YWIDE and the other Short coordinates are limited to 32767. Assigning a larger value
+    ''' throws OverflowException instead of wrapping.
+    ''' </summary>
+    Private XWIDE As Short 'CADの横幅
+    Private GroupCode As Short
+    Private YWIDE As Short 'CADの縦幅
+    Private _shapeHeight As Single 'NEWの高さ
+    Private _shapeTop As Single
+    Private _shapeLeft As Single
+    Private _shapeWidth As Single 'NEWの幅
+    Private _rotation As Single
+    Private FlipVertical As Short
+    Private FlipHorizontal As Short
+    Private _entityType As String
+    Private _dxfVertexIndex As Short
+    Private _closedFlag As Short
+    Private PointCount As Short
+    Private Y As Short
+    ''' <summary>
+    ''' PointsX, PointsY, SegmentTypes and the first dimension of OutputCoords each have indices 0
+    ''' to 1000, that is 1001 slots. An index above 1000 throws IndexOutOfRangeException.
+    ''' </summary>
+    Private PointsX(1000) As Single
+    Private PointsY(1000) As Single
+    Private StartX2 As Single
+    Private StartY2 As Single
+    Private EndX As Single
+    Private EndY As Single
+    Private SxfTempPath As String
+    Private DxfTempPath As String
+    Private DxOutlineEnabled As Short
+    Private ZENHAN As Short
+    Private TEIGICUT As Short
+    Private BlackWhiteMode As Short
+    Private YOUSHI As Short
+    Private NURISW As Short
+    Private PCUT As Short
+    Private _lineBreak As Short
+    Private HANKAKU As Short
+    Private FURIGANA As Short
+    Private ExportFormat As Short
+    Private CELLNURI As Short
+    Private FONTA As Short
+    Private _rotate90 As Short
+    Private SEIDOK As Single
+    Private SEIDOM As Single
+    Private _lineCorrection As Short
+    Private KETUSET As Short
+    Private PRFONTN As Short
+    Private _tableBoxSpacing As Single
+    Private XOffset As Single
+    Private TATEPICH As Single
+    Private OriginY As Single
+    Private TextWidth2 As Single
+    Private OriginX As Single
+    Private HorizontalRatio1 As Single
+    Private HorizontalRatio2 As Single
+    Private VerticalRatio1 As Single
+    Private VerticalRatio2 As Single
+    Private YOKOPICH As Single
+    Private YOffset As Single
+    Private CircleRatio As Single
+    ''' <summary>
+    ''' DxfLineStyles, DxfLineStyleCodes, DxfLineNames and SxfLineStyleCodes all use indices 0 to 8
+    ''' and share that range.
+    ''' </summary>
+    Private DxfLineStyles(8) As String
+    Private AUTOFON(6) As String
+    Private LayerNames(18) As String
+    Private LineWeightCodes(5) As Short
+    ''' <summary>
+    ''' This is a two-row table, rows 0 and 1, with columns 0 to 30.
+    ''' </summary>
+    Private PRFONT(1, 30) As String
+    Private LayerCount As Short
+    Private OUTLY As Short
+    Private LayerSeq As Short
+    Private LAYX(18) As Short
+    Private LAYCUT(18) As Short
+    Private _dxfLayer As String
+    ''' <summary>
+    ''' Indices run 0 to 256 inclusive, so there are 257 entries. DxfColorCodes uses the same range,
+    ''' and the two arrays line up by index.
+    ''' </summary>
+    Private ColourNames(256) As String
+    Private NURIC As Short
+    Private SXLCQ1 As Short
+    Private ColourCount As Short
+    Private NURILC As Short
+    Private LineCapState As Short
+    Private DxfColorCodes(256) As Short
+    Private StyleNames(20) As String
+    Private SxfLineStyleCodes(8) As Short
+    Private LineWriteMode As Short
+    Private SXLSQ1 As Short
+    Private DxfLineStyleCodes(8) As Short
+    Private DxfLineNames(8) As String
+    Private _dxfLineStyle As String
+    Private LineWeightStrings(XLLASTCELL - 1) As String
+    Private WEI1 As Short
+    Private Weight As Short
+    Private LineWeightIndex As Short
+    Private FontNames(100) As String
+    Private DXFON(20) As String
+    Private DXFONT(20) As Short
+    Private DXFONN As Short
+    Private ARCRY As Single
+    Private _arcSweep As Single
+    Private _arcStartAngle As Single
+    Private ARCR As Single
+    Private _arcCenterX As Single
+    Private LengthFactorB As Single
+    Private RunLength As Single
+    Private CenterX As Single
+    Private DrawX As Single
+    Private DrawY As Single
+    Private CenterY As Single
+    Private LengthFactorA As Single
+    Private LengthFactorC As Single
+    Private ARCY As Single
+    Private _angleResult As Single
+    Private _arcEndAngle As Single
+    Private ARCRX As Single
+    Private RotationAngle As Single
+    Private KAIM As Single
+    Private ArcScaleX As Short
+    Private ARCSY As Short
+    Private CurrentFont As String
+    Private LineBuffer As String
+    Private GMAIN As String
+    Private FeatureBuffer As String
+    Private CodeText As String
+    Private DrawingCount As Integer
+    Private KEISENSW As Short 'CADの線種を使用[1]しない[0]
+    Private FigureFlag As Short 'CADの図形をそのまま読込[1] 図面枠の内側のみ[0]
+    Private MeasureOnlySaved As Short
+    Private FontCount As Short ''SXFフォントデータ復活用
+    Private RDIR As String
+    Private RESFILE As String
+    Private _driveLetter As String
+    Private DrivePath As String
+    Private WORKFILE As String
+    Private INTAPURITA As Short
+    Private HOUZIN As Short
+    Private _circleLimitExtra As Single
+    Private ONURI As Short
+    Private CosRotation As Single
+    Private SinRotation As Single
+    ''' <summary>
+    ''' Arrays declared without bounds are Nothing until a ReDim gives them a size. Indexing one
+    ''' before that throws a NullReferenceException.
+    ''' </summary>
+    Private OCC(,) As Single
+    Private BeginArrowWidth As Short
+    Private BeginArrowLength As Short
+    Private _swapArrowLength As Short
+    Private YASTYE As Short
+    Private BeginArrowStyle As Short
+    Private YASTY As Short
+    Private _swapArrowWidth As Short
+    Private YALE As Short
+    Private EndArrowWidth As Short
+    Private TextEndX As Single
+    Private TextEndY As Single
+    Private _savedStartAngle As Single
+    Private ShapeX2 As Single
+    Private ShapeX1 As Single
+    Private ShapeY1 As Single
+    Private ShapeY2 As Single
+    Private _savedEndAngle As Single
+    Private OHA As Single
+    Private BoxBottom As Single
+    Private BoxLeft As Single
+    Private BoxRight As Single
+    Private BoxTop As Single
+    Private OWA As Single
+    Private _adjStartPointX As Single
+    Private _adjStartPointY As Single
+    Private _adjEndPointX As Single
+    Private _adjEndPointY As Single
+    Private OutputCount As Short
+    Private TXTUND As Short
+    Private LLTYPE As Short '線種
+    Private OBJTYPE As Short 'オブジェクトの種類
+    Private OJJ As Short
+    Private OBJ As String
+    Private AspectX As Single
+    Private OI3 As Single
+    Private OI1 As Single
+    Private OI2 As Single
+    Private OI4 As Single
+    Private AspectY As Single
+    Private ERRMEMO As Integer
+    Private SegmentTypes(1000) As Short
+    Private OutputCoords(1000, 1) As Single
+    Private SavedSegmentWeight As Short
+    Private SavedLineCap As Short
+    Private FURIS(200) As String
+    Private FURINO(1, 200) As Short
+    Private FURIXY(3, 400) As Single
+    Private FURIGYOUM1 As Short
+    Private FURICENT1 As Single
+    Private FURICENT2 As Single
+    Private FURIGR As Short
+    Private FURISOU As String
+    Private TXTALL As String '文字列(全角)連結
+    Private FURIALL As String '文字列(半角混在)連結
+    Private FURIMT As Short
+    Private FURITYPE As Short
+    Private FURINN As Short
+    Private FURIMC As Short
+    Private FURIP1 As Single
+    Private FURIL1 As Single
+    Private FURIST As Single
+    Private FURIL2 As Single
+    Private FURIP2 As Single
+    Private SW1 As Short
+    Private XMAX As Short
+    Private XMIN As Short
+    Private _matchPosition As Short
+    Private XK As Short
+    Private YK As Short
+    Private _searchPosition As Short
+    Private YMIN As Short
+    Private YMAX As Short
+    Private StateIndex As Short
+    Private WLEN As Single
+    Private XEA As Single
+    Private XBA As Single
+    Private TLEN As Single
+    Private YBA As Single
+    Private YEA As Single
+    Private TLENA As Single
+    Private TEXA As String
+    Private TBUN(99) As String
+    Private TGYON As Short
+    Private TextGroupCount As Short
+    Private YCELMAX As String
+    Private YCEL As String
+    Private XCEL As String
+    Private XCELMAX As String
+    Private CurrentChar As String
+    Private STY1 As Short
+    Private SavedAlignX As Short
+    Private AlignY As Short
+    Private AlignX As Short
+    Private SavedAlignY As Short
+    Private StyleType As Short
+    Private ZOKU As Integer
+    Private LS As String
+    Private SINKAI As Single
+    Private CELW As Single
+    Private CELX As Single
+    Private CELY As Single
+    Private CELH As Single
+    Private COSKAI As Single
+    Private SX As String
+    Private SY As String
+    Private CY2 As Short
+    Private CY1 As Short
+    Private CX1 As Short
+    Private CX2 As Short
+    Private TATE As Short
+    Private CX As Short
+    Private CY As Short
+    Private SXFFILE As String
+    Private FONTSTY As String
+    Private DXFFILE As String
+    Private TextContent As String
+    Private FONTSIZ As Single
+    Private FONTPOZX As Integer
+    Private FONTPOZY As Integer
+    Private TEXFUTO As Short
+    Private TEXITA As Short
+    Private DYCL As Single
+    Private DTLEN As Single
+    Private SLLA As Single
+    Private SegmentAdvance As Single
+    Private DxEndX As Single
+    Private DxStartX As Single
+    Private StartX As Single
+    Private StartY As Single
+    Private DxStartY As Single
+    Private DxEndY As Single
+    Private SegmentCharFactor As Single
+    Private STLEN As Single
+    Private CellOffsetX As Single
+    Private CharWidth As Single
+    Private SDTEX As String
+    Private TextWidth As Single
+    Private TextHeight As Single
+    Private FURIYOUTW As Single
+    Private DTPICH As Single
+    Private SUMILA As Single
+    Private STPICH As Single
+    Private FitFactor As Single
+    Private SegmentCharCount As Short
+    Private YTEIGICOLN As Short
+    Private HatchCount As Short
+    Private MH8 As Short
+    Private MH4 As Short
+    Private MH6 As Short
+    Private MH2 As Short
+    Private ReferenceSwitch As Short
+    Private KARICOL As Short
+    ''' <summary>
+    ''' The first dimension runs 0 to 3 and the second 0 to 256, the same index range as the colour
+    ''' arrays.
+    ''' </summary>
+    Private YTEIG3(3, 256) As Short
+    Private INGI As Single
+    Private TEXTSTY As String
+    Private RANG As String
+    Private RANG1 As String
+    Private OWS As Single
+    Private OLS As Single
+    Private OTS As Single
+    Private OHS As Single
+    Private Balance As Short
+    Private PlacementRow As Short
+    Private PlacementColumn As Short
+    Private _colorValue As Integer
+    ''' <summary>
+    ''' This is a one-element array. Only index 0 is valid.
+    ''' </summary>
+    Private R(0) As Short
+    Private RGB3(3) As Integer
+    Private TPICH2 As Single
+    Private ScaledSpacing As Single
+    Private TPICH1 As Single
+    Private ITAHOSEI As Single
+    Private FileName As String
+    Private MAINTH As Single
+    Private FURITH As Single
+    Private MAINFONT As String
+    Private FURIFONT As String
+    Private MAINCOL As Short
+    Private MAINFUTO As Short
+    Private MAINITA As Short
+    Private FURIITA As Short
+    Private FURIFUTO As Short
+    Private FURICOL As Short
+    Private TXTKAI As Single
+    Private TXTFIT As Short
+    Private StrikeFlag As Short
+    Private CharFactorC As Single
+    Private CharFactorA As Single
+    Private SpacingFactor1 As Single
+    Private SpacingFactor2 As Single
+    Private CharFactorB As Single
+    Private LineLengthFactor As Single
+    Private TEXTN As Short
+    Private CharCode As Short
+    Private TEXIND As Short
+    Private INDPOINT As Short
+    Private CELSITA As Short
+    Private CELMIGI As Short
+    Private ASIZE As Short
+    Private MPICH As Single
+    Private SavedStartX As Single
+    Private SX1 As Single
+    Private SY1 As Single
+    Private SavedStartY As Single
+    Private STANFONT As String
+    Private STANFONTSIZE As Single
+    Private SFO As Short
+    Private JOBG As Short
+    Private OBJALLNN As Short
+    Private JobCount As Short
+    Private CELLNURIN As Short
+    ''' <summary>
+    ''' This has four rows, 0 to 3, for each of up to 1001 columns, 0 to 1000.
+    ''' </summary>
+    Private CELNURIC(3, 1000) As Short
+    ''' <summary>
+    ''' ComponentUsage, PX, PY, CE and KETU also start as Nothing and need a ReDim before first use.
+    ''' </summary>
+    Private ComponentUsage(,) As Short
+    Private PX(,) As Single
+    Private PY(,) As Single
+    Private CE(,,) As Short
+    Private KETU(,) As String
+    Private KYUSEIKAIGYOU As Short
+    Private GOKAN As Short
+    Private FREEX As Short
+    Private FREEY As Short
+    Private FREEN As Short
+    Private FREEC As Short
+    Private FREEA As Short
+    Private FigureCount As Short
+    Private Acad2000Flag As Short
+    Private Acad2000Handle As Short
+    Private STROKEFONT As Short
+    Private DxWeight As Short
+    Private SavedDxWeight As Short
+    Private ZUTEXTSW As Short
+    Private ZUTEXTL As Single
+    Private ZUTEXTR As Single
+    Private ZUTEXTB As Single
+    Private ZUTEXTT As Single
+    Private XCA As Single
+    Private YCA As Single
+    ''' <summary>
+    ''' The time is read once, when the form is constructed. SEIREKI and KONGETU keep that year and
+    ''' month for the life of the form, even if it stays open past a month end. dtNow must stay
+    ''' declared above them: moved below, it would still be the default DateTime when they read it,
+    ''' and they would get year 1, month 1.
+    ''' </summary>
+    Private dtNow As DateTime = Date.Now
+    ''' <summary>
+    ''' Year is narrowed to Short implicitly. Any four-digit year fits within the Short maximum of
+    ''' 32767.
+    ''' </summary>
+    Private SEIREKI As Short = dtNow.Year
+    Private KONGETU As Short = dtNow.Month
+    Private SHOUMINEN As Integer
+    Private SHOUMITUKI As Integer
+    Private RENKA As Integer
+    Public Const RENKAM As Integer = 0
+
+End Class
