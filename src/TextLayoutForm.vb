@@ -62,6 +62,110 @@ Partial Class TextLayoutForm
     Public WithEvents Label54 As System.Windows.Forms.Label
     Public WithEvents Label13 As System.Windows.Forms.Label
     Public WithEvents Label14 As System.Windows.Forms.Label
+	'メモ: 以下のプロシージャは Windows フォーム デザイナで必要です。
+	'Windows フォーム デザイナを使用して変更できます。
+	'コード エディタを使って変更しないでください。
+	<System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+		Me.components = New System.ComponentModel.Container
+		Me.ToolTip1 = New System.Windows.Forms.ToolTip(components)
+		Me.Drive1 = New Microsoft.VisualBasic.Compatibility.VB6.DriveListBox
+		Me.Dir1 = New Microsoft.VisualBasic.Compatibility.VB6.DirListBox
+		Me.File1 = New Microsoft.VisualBasic.Compatibility.VB6.FileListBox
+		Me.List1 = New System.Windows.Forms.ListBox
+		Me.Label1 = New System.Windows.Forms.Label
+		Me.Text1 = New System.Windows.Forms.TextBox
+		Me.Label2 = New System.Windows.Forms.Label
+		Me.Text2 = New System.Windows.Forms.TextBox
+		Me.CheckBox1 = New System.Windows.Forms.CheckBox
+		Me.Command1 = New System.Windows.Forms.Button
+		Me.Text3 = New System.Windows.Forms.TextBox
+		Me.Text4 = New System.Windows.Forms.TextBox
+		Me.Label9 = New System.Windows.Forms.Label
+		Me.Label6 = New System.Windows.Forms.Label
+		Me.SuspendLayout()
+		Me.Font = New System.Drawing.Font("ＭＳ Ｐゴシック", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(128, Byte))
+		Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
+		Me.MaximizeBox = False
+		Me.Text = "TextLayoutForm"
+		Me.ClientSize = New System.Drawing.Size(560, 322)
+		Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
+		Me.Name = "TextLayoutForm"
+		Me.Drive1.Location = New System.Drawing.Point(8, 8)
+		Me.Drive1.Size = New System.Drawing.Size(170, 20)
+		Me.Drive1.TabIndex = 0
+		Me.Drive1.Name = "Drive1"
+		Me.Dir1.Location = New System.Drawing.Point(8, 34)
+		Me.Dir1.Size = New System.Drawing.Size(170, 96)
+		Me.Dir1.TabIndex = 1
+		Me.Dir1.Name = "Dir1"
+		Me.File1.Location = New System.Drawing.Point(8, 136)
+		Me.File1.Size = New System.Drawing.Size(170, 96)
+		Me.File1.TabIndex = 2
+		Me.File1.Name = "File1"
+		Me.List1.Location = New System.Drawing.Point(186, 8)
+		Me.List1.Size = New System.Drawing.Size(180, 224)
+		Me.List1.SelectionMode = System.Windows.Forms.SelectionMode.MultiExtended
+		Me.List1.TabIndex = 3
+		Me.List1.Name = "List1"
+		Me.Label1.Text = "用紙（A）"
+		Me.Label1.Location = New System.Drawing.Point(374, 11)
+		Me.Label1.Size = New System.Drawing.Size(80, 16)
+		Me.Label1.Name = "Label1"
+		Me.Text1.Location = New System.Drawing.Point(460, 8)
+		Me.Text1.Size = New System.Drawing.Size(40, 19)
+		Me.Text1.TabIndex = 4
+		Me.Text1.Name = "Text1"
+		Me.Label2.Text = "縮尺　１／"
+		Me.Label2.Location = New System.Drawing.Point(374, 37)
+		Me.Label2.Size = New System.Drawing.Size(80, 16)
+		Me.Label2.Name = "Label2"
+		Me.Text2.Location = New System.Drawing.Point(460, 34)
+		Me.Text2.Size = New System.Drawing.Size(60, 19)
+		Me.Text2.TabIndex = 5
+		Me.Text2.Name = "Text2"
+		Me.CheckBox1.Text = "細尺"
+		Me.CheckBox1.Location = New System.Drawing.Point(374, 60)
+		Me.CheckBox1.Size = New System.Drawing.Size(170, 20)
+		Me.CheckBox1.TabIndex = 6
+		Me.CheckBox1.Name = "CheckBox1"
+		Me.Command1.Text = "選択したシートを変換"
+		Me.Command1.Location = New System.Drawing.Point(374, 88)
+		Me.Command1.Size = New System.Drawing.Size(176, 40)
+		Me.Command1.TabIndex = 7
+		Me.Command1.Name = "Command1"
+		Me.Text3.ReadOnly = True
+		Me.Text3.Location = New System.Drawing.Point(374, 140)
+		Me.Text3.Size = New System.Drawing.Size(176, 19)
+		Me.Text3.TabStop = False
+		Me.Text3.Name = "Text3"
+		Me.Text4.ReadOnly = True
+		Me.Text4.Location = New System.Drawing.Point(374, 166)
+		Me.Text4.Size = New System.Drawing.Size(176, 19)
+		Me.Text4.TabStop = False
+		Me.Text4.Name = "Text4"
+		Me.Label9.Location = New System.Drawing.Point(8, 240)
+		Me.Label9.Size = New System.Drawing.Size(544, 48)
+		Me.Label9.Name = "Label9"
+		Me.Label6.Location = New System.Drawing.Point(8, 290)
+		Me.Label6.Size = New System.Drawing.Size(544, 28)
+		Me.Label6.Name = "Label6"
+		Me.Controls.Add(Drive1)
+		Me.Controls.Add(Dir1)
+		Me.Controls.Add(File1)
+		Me.Controls.Add(List1)
+		Me.Controls.Add(Label1)
+		Me.Controls.Add(Text1)
+		Me.Controls.Add(Label2)
+		Me.Controls.Add(Text2)
+		Me.Controls.Add(CheckBox1)
+		Me.Controls.Add(Command1)
+		Me.Controls.Add(Text3)
+		Me.Controls.Add(Text4)
+		Me.Controls.Add(Label9)
+		Me.Controls.Add(Label6)
+		Me.ResumeLayout(False)
+		Me.PerformLayout()
+	End Sub
 #End Region
     ''' <summary>
     ''' This field is Public, so other forms can set it as well as this one.

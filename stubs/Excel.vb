@@ -1,0 +1,143 @@
+' Stand-in for Microsoft Excel's automation object model (ProgId "Excel.Application"), which this
+' machine does not have. It keeps Excel's meanings (1-based indexes, points, "$A$1" addresses,
+' the XL* and mso values) and reads the workbook through NPOI. Only the members that the program
+' calls are here.
+Imports System.IO
+Imports System.Runtime.InteropServices
+Imports NPOI.SS.UserModel
+
+Namespace Excel
+
+    <ProgId("Excel.Application")>
+    Public Class Application
+        Private ReadOnly _workbooks As New Workbooks(Me)
+
+        ''' <summary>Excel 2010.</summary>
+        Public ReadOnly Property Version As String = "14.0"
+        Public Property DisplayAlerts As Boolean = True
+        ''' <summary>Japanese Excel's standard font.</summary>
+        Public ReadOnly Property StandardFont As String = "ＭＳ Ｐゴシック"
+        Public ReadOnly Property StandardFontSize As Double = 11
+
+        Public ReadOnly Property Workbooks As Workbooks
+            Get
+                Return _workbooks
+            End Get
+        End Property
+
+        ''' <summary>The sheets of the active (last opened) workbook.</summary>
+        Public ReadOnly Property Sheets As Sheets
+            Get
+                Return _workbooks.Active.Worksheets
+            End Get
+        End Property
+
+        ''' <summary>Closes every workbook without saving.</summary>
+        Public Sub Quit()
+            _workbooks.CloseAll()
+        End Sub
+    End Class
+
+    Public Class Workbooks
+        Private ReadOnly _books As New List(Of Workbook)
+        Friend ReadOnly Application As Application
+
+        Friend Sub New(ByVal app As Application)
+            Application = app
+        End Sub
+
+        Friend ReadOnly Property Active As Workbook
+            Get
+                Return _books(_books.Count - 1)
+            End Get
+        End Property
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return _books.Count
+            End Get
+        End Property
+
+        ''' <summary>Reads an .xls or .xlsx file; the stand-in never writes it back.</summary>
+        Public Function Open(ByVal Filename As String, Optional ByVal UpdateLinks As Object = Nothing, Optional ByVal [ReadOnly] As Object = Nothing) As Workbook
+            Dim book As IWorkbook
+            Using s As New FileStream(Filename.Replace("\"c, Path.DirectorySeparatorChar), FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+                book = WorkbookFactory.Create(s)
+            End Using
+            Dim w As New Workbook(book, Path.GetFileName(Filename))
+            _books.Add(w)
+            Return w
+        End Function
+
+        Friend Sub CloseAll()
+            For Each b As Workbook In _books
+                b.Book.Close()
+            Next
+            _books.Clear()
+        End Sub
+    End Class
+
+    Public Class Workbook
+        Friend ReadOnly Book As IWorkbook
+        Private ReadOnly _sheets As Sheets
+        Public ReadOnly Property Name As String
+
+        Friend Sub New(ByVal book As IWorkbook, ByVal fileName As String)
+            Me.Book = book
+            Name = fileName
+            _sheets = New Sheets(Me)
+        End Sub
+
+        Public ReadOnly Property Worksheets As Sheets
+            Get
+                Return _sheets
+            End Get
+        End Property
+    End Class
+
+    Public Class Sheets
+        Private ReadOnly _list As New List(Of Worksheet)
+
+        Friend Sub New(ByVal owner As Workbook)
+            For i As Integer = 0 To owner.Book.NumberOfSheets - 1
+                _list.Add(New Worksheet(owner, owner.Book.GetSheetAt(i)))
+            Next
+        End Sub
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return _list.Count
+            End Get
+        End Property
+
+        ''' <summary>Index from 1, or a sheet's name.</summary>
+        Default Public ReadOnly Property Item(ByVal Index As Object) As Worksheet
+            Get
+                If TypeOf Index Is String Then Return _list.Find(Function(w) w.Name = CStr(Index))
+                Return _list(CInt(Index) - 1)
+            End Get
+        End Property
+    End Class
+
+    Public Class Worksheet
+        Friend ReadOnly Parent As Workbook
+        Friend ReadOnly Sheet As ISheet
+
+        Friend Sub New(ByVal owner As Workbook, ByVal sheet As ISheet)
+            Parent = owner
+            Me.Sheet = sheet
+        End Sub
+
+        Public ReadOnly Property Name As String
+            Get
+                Return Sheet.SheetName
+            End Get
+        End Property
+
+        ''' <summary>Makes this the active sheet of its workbook.</summary>
+        Public Sub [Select]()
+            Parent.Book.SetActiveSheet(Parent.Book.GetSheetIndex(Sheet))
+        End Sub
+    End Class
+
+End Namespace

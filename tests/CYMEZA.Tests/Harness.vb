@@ -1,0 +1,69 @@
+Imports System.Reflection
+
+''' <summary>Drives the program's own window as a user does: folder, file, sheets, buttons, answers.</summary>
+Module Harness
+    Public Messages As New List(Of String)
+    Private _answer As DialogResult
+    Private WithEvents _timer As Timer
+
+    Sub Check(ByVal condition As Boolean, ByVal what As String)
+        If Not condition Then Throw New Exception(what)
+    End Sub
+
+    Function NewFolder() As String
+        Dim d As String = Path.Combine(Path.GetTempPath(), "cymeza-" & Guid.NewGuid().ToString("N").Substring(0, 8))
+        Directory.CreateDirectory(d)
+        Return d
+    End Function
+
+    ''' <summary>The program's main window, its default instance as the program starts it.</summary>
+    Function StartForm() As CYMEZA.TextLayoutForm
+        Dim f As CYMEZA.TextLayoutForm = CYMEZA.My.MyProject.Forms.TextLayoutForm
+        f.Show()
+        Application.DoEvents()
+        Return f
+    End Function
+
+    Sub CloseForm()
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            f.Close()
+            f.Dispose()
+        Next
+        CYMEZA.My.MyProject.Forms.TextLayoutForm = Nothing
+    End Sub
+
+    ''' <summary>Opens FOLDER in Dir1 and clicks FILE in File1.</summary>
+    Sub OpenBook(ByVal f As CYMEZA.TextLayoutForm, ByVal folder As String, ByVal file As String)
+        f.Dir1.Path = folder
+        Dim i As Integer = f.File1.Items.IndexOf(file)
+        Check(i >= 0, file & " is not listed in File1")
+        f.File1.SelectedIndex = i
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>Selects the sheets and clicks Command1; every message box is answered ANSWER.</summary>
+    Sub Convert(ByVal f As CYMEZA.TextLayoutForm, ByVal answer As DialogResult, ByVal ParamArray sheets As String())
+        f.List1.ClearSelected()
+        For Each s As String In sheets
+            f.List1.SetSelected(f.List1.Items.IndexOf(s), True)
+        Next
+        AnswerMessages(answer)
+        f.Command1.PerformClick()
+        _timer.Stop()
+    End Sub
+
+    Sub AnswerMessages(ByVal answer As DialogResult)
+        Messages.Clear()
+        _answer = answer
+        _timer = New Timer With {.Interval = 50}
+        _timer.Start()
+    End Sub
+
+    Private Sub Tick(ByVal sender As Object, ByVal e As EventArgs) Handles _timer.Tick
+        For Each box As Form In Application.OpenForms.Cast(Of Form)().ToList()
+            If box.GetType().Name <> "MessageBoxForm" Then Continue For
+            Messages.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
+            box.DialogResult = _answer
+        Next
+    End Sub
+End Module

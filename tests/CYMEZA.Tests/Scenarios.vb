@@ -1,0 +1,2 @@
+Module Scenarios
+End Module
