@@ -134,6 +134,43 @@ Namespace Excel
             End Get
         End Property
 
+        ''' <summary>Every cell of the sheet.</summary>
+        Public ReadOnly Property Cells As Range
+            Get
+                Return New Range(Me, 1, 1, MaxRows, MaxColumns)
+            End Get
+        End Property
+
+        ''' <summary>"A:A" (columns), "5:5" (rows), "$B$3" or "$B$2:$D$3".</summary>
+        Public Function Range(ByVal Cell1 As String) As Range
+            Dim ends As String() = Cell1.Replace("$", "").Split(":"c)
+            Dim r1, c1, r2, c2 As Integer
+            ParseCell(ends(0), r1, c1)
+            ParseCell(ends(ends.Length - 1), r2, c2)
+            If r1 = 0 Then r1 = 1 : r2 = MaxRows
+            If c1 = 0 Then c1 = 1 : c2 = MaxColumns
+            Return New Range(Me, r1, c1, r2, c2)
+        End Function
+
+        Private Shared Sub ParseCell(ByVal text As String, ByRef row As Integer, ByRef col As Integer)
+            row = 0 : col = 0
+            For Each ch As Char In text.ToUpperInvariant()
+                If Char.IsLetter(ch) Then col = col * 26 + AscW(ch) - 64 Else row = row * 10 + AscW(ch) - 48
+            Next
+        End Sub
+
+        Friend ReadOnly Property MaxRows As Integer
+            Get
+                Return Parent.Book.SpreadsheetVersion.MaxRows
+            End Get
+        End Property
+
+        Friend ReadOnly Property MaxColumns As Integer
+            Get
+                Return Parent.Book.SpreadsheetVersion.MaxColumns
+            End Get
+        End Property
+
         ''' <summary>Makes this the active sheet of its workbook.</summary>
         Public Sub [Select]()
             Parent.Book.SetActiveSheet(Parent.Book.GetSheetIndex(Sheet))
