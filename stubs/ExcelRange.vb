@@ -344,7 +344,7 @@ Namespace Excel
         End Function
 
         Function [Of](ByVal book As IWorkbook, ByVal style As ICellStyle, ByVal side As BorderSide, ByVal index As Short) As Integer
-            If TypeOf style Is XSSFCellStyle Then Return Rgb(CType(style, XSSFCellStyle).GetBorderColor(side))
+            If TypeOf style Is XSSFCellStyle AndAlso side <> BorderSide.DIAGONAL Then Return Rgb(CType(style, XSSFCellStyle).GetBorderColor(side))
             Return Indexed(book, index)
         End Function
     End Module

@@ -3,7 +3,7 @@ Imports System.Reflection
 ''' <summary>Drives the program's own window as a user does: folder, file, sheets, buttons, answers.</summary>
 Module Harness
     Public Messages As New List(Of String)
-    Private _answer As DialogResult
+    Private _answers As New Queue(Of DialogResult)
     Private WithEvents _timer As Timer
 
     Sub Check(ByVal condition As Boolean, ByVal what As String)
@@ -41,29 +41,29 @@ Module Harness
         Application.DoEvents()
     End Sub
 
-    ''' <summary>Selects the sheets and clicks Command1; every message box is answered ANSWER.</summary>
-    Sub Convert(ByVal f As CYMEZA.TextLayoutForm, ByVal answer As DialogResult, ByVal ParamArray sheets As String())
+    ''' <summary>Selects the sheets and clicks Command1; the message boxes get ANSWERS in turn.</summary>
+    Sub Convert(ByVal f As CYMEZA.TextLayoutForm, ByVal answers As DialogResult(), ByVal ParamArray sheets As String())
         f.List1.ClearSelected()
         For Each s As String In sheets
             f.List1.SetSelected(f.List1.Items.IndexOf(s), True)
         Next
-        AnswerMessages(answer)
+        AnswerMessages(answers)
         f.Command1.PerformClick()
         _timer.Stop()
     End Sub
 
-    Sub AnswerMessages(ByVal answer As DialogResult)
+    Sub AnswerMessages(ByVal answers As DialogResult())
         Messages.Clear()
-        _answer = answer
-        _timer = New Timer With {.Interval = 50}
+        _answers = New Queue(Of DialogResult)(answers)
+        _timer = New Timer With {.Interval = 20}
         _timer.Start()
     End Sub
 
     Private Sub Tick(ByVal sender As Object, ByVal e As EventArgs) Handles _timer.Tick
         For Each box As Form In Application.OpenForms.Cast(Of Form)().ToList()
-            If box.GetType().Name <> "MessageBoxForm" Then Continue For
+            If box.GetType().Name <> "MessageBoxForm" OrElse box.DialogResult <> DialogResult.None Then Continue For
             Messages.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
-            box.DialogResult = _answer
+            box.DialogResult = _answers.Dequeue()
         Next
     End Sub
 End Module

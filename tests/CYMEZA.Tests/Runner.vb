@@ -16,6 +16,7 @@ Module Runner
         For Each t As Type In GetType(Runner).Assembly.GetTypes()
             If Not t.Name.EndsWith("Tests") Then Continue For
             For Each m As MethodInfo In t.GetMethods(BindingFlags.Public Or BindingFlags.Static Or BindingFlags.DeclaredOnly)
+                If m.ReturnType IsNot GetType(Void) OrElse m.GetParameters().Length > 0 Then Continue For
                 If args.Length > 0 AndAlso Not m.Name.Contains(args(0)) Then Continue For
                 Try
                     m.Invoke(Nothing, Nothing)
