@@ -108,7 +108,80 @@ NEXT_CELL:
         GOSUBCELINE()
     End Sub
 
+    '
+    '  ***　図形　各図形を OBJBUN に渡し、図形の文字を GOSUBMTEXP に渡す　***
+    '
     Private Sub GOSUBZUKEI()
+        FigureCount = 0
+        OBJALLNN = xlSheet.Shapes.Count
+        For OJJ = 1 To OBJALLNN
+            JobCount = JobCount + 1 : GOSUBPIC()
+            If CANCELMEMO = 1 Then Exit Sub
+            _shape = xlSheet.Shapes.Item(OJJ)
+            OBJ = _shape.Name
+            '位置と大きさ（ポイント→mm）
+            OLS = _shape.Left : OTS = _shape.Top : OWS = _shape.Width : OHS = _shape.Height
+            _shapeLeft = OLS * 25.4 / 72 : _shapeTop = OTS * 25.4 / 72
+            _shapeWidth = OWS * 25.4 / 72 : _shapeHeight = OHS * 25.4 / 72
+            _rotation = _shape.Rotation
+            FlipHorizontal = 0 : FlipVertical = 0
+            If _shape.HorizontalFlip Then ToggleFlipHorizontal()
+            If _shape.VerticalFlip Then GOSUBFURAGUV()
+            '線
+            If _shape.Line.Visible Then
+                StyleType = _shape.Line.DashStyle
+                Weight = _shape.Line.Weight * 4
+                _colorValue = _shape.Line.ForeColor.RGB
+                ApplyTextStyleFlags()
+                Balance = 1
+            Else
+                LineWeightIndex = 0
+                Balance = 0
+            End If
+            '塗り
+            If _shape.Fill.Visible Then
+                _colorValue = _shape.Fill.ForeColor.RGB
+                MapColorToIndex()
+                NURILC = ColourCount
+            Else
+                NURILC = 0
+            End If
+            OBJBUN()
+            '図形の文字
+            TEXA = ""
+            On Error Resume Next
+            TEXA = _shape.TextFrame.Characters.Text
+            On Error GoTo 0
+            If ZUTEXTSW = 1 And TEXA > "" Then
+                If RENKA = 0 Then TEXA = Microsoft.VisualBasic.Left(TEXA, FREEN)
+                XBA = _shapeLeft : YBA = _shapeTop
+                XEA = _shapeLeft + _shapeWidth : YEA = _shapeTop + _shapeHeight
+                ZUTEXTL = _shape.TextFrame.MarginLeft * 25.4 / 72
+                ZUTEXTR = _shape.TextFrame.MarginRight * 25.4 / 72
+                ZUTEXTT = _shape.TextFrame.MarginTop * 25.4 / 72
+                ZUTEXTB = _shape.TextFrame.MarginBottom * 25.4 / 72
+                CurrentFont = _shape.TextFrame.Characters.Font.Name
+                RotationAngle = _shape.TextFrame.Orientation
+                GOSUBTATEKAI() : GOSUBFONTNO() : GOSUBFONTGET()
+                MAINFONT = CurrentFont
+                FONTSIZ = _shape.TextFrame.Characters.Font.Size
+                GOSUBTSIZE() : MAINTH = TextHeight
+                FONTSTY = _shape.TextFrame.Characters.Font.FontStyle
+                GOSUBFONTSTY() : MAINFUTO = TEXFUTO : MAINITA = TEXITA
+                _colorValue = _shape.TextFrame.Characters.Font.Color
+                MapColorToIndex() : MAINCOL = ColourCount
+                FONTPOZX = _shape.TextFrame.HorizontalAlignment
+                FONTPOZY = _shape.TextFrame.VerticalAlignment
+                GOSUBFONTPOZX() : GOSUBFONTPOZY()
+                TEXIND = 0 : TXTKAI = 1 : TXTFIT = 0
+                StrikeFlag = Math.Abs(CInt(_shape.TextFrame.Characters.Font.Strikethrough))
+                If _shape.TextFrame.Characters.Font.Underline = XLNONE Then TXTUND = 0 Else TXTUND = 1
+                FURINN = 0 : FURITH = 0
+                FigureFlag = 1
+                GOSUBMTEXP()
+                FigureFlag = 0
+            End If
+        Next
     End Sub
 
 End Class

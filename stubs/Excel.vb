@@ -171,6 +171,30 @@ Namespace Excel
             End Get
         End Property
 
+        ''' <summary>The width of column C (from 0) in points.</summary>
+        Friend Function ColumnPoints(ByVal c As Integer) As Double
+            If Sheet.IsColumnHidden(c) Then Return 0
+            Return Sheet.GetColumnWidthInPixels(c) * 0.75
+        End Function
+
+        ''' <summary>The height of row R (from 0) in points.</summary>
+        Friend Function RowPoints(ByVal r As Integer) As Double
+            Dim row As IRow = Sheet.GetRow(r)
+            If row Is Nothing Then Return Sheet.DefaultRowHeightInPoints
+            If row.ZeroHeight Then Return 0
+            Return row.HeightInPoints
+        End Function
+
+        Private _shapes As Shapes
+
+        ''' <summary>The drawing objects of the sheet, read once.</summary>
+        Public ReadOnly Property Shapes As Shapes
+            Get
+                If _shapes Is Nothing Then _shapes = New Shapes(Me)
+                Return _shapes
+            End Get
+        End Property
+
         ''' <summary>Makes this the active sheet of its workbook.</summary>
         Public Sub [Select]()
             Parent.Book.SetActiveSheet(Parent.Book.GetSheetIndex(Sheet))

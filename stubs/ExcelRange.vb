@@ -53,7 +53,7 @@ Namespace Excel
             Get
                 Dim w As Double = 0
                 For c As Integer = Col1 - 1 To Col2 - 1
-                    If Not S.IsColumnHidden(c) Then w += S.GetColumnWidthInPixels(c) * 0.75
+                    w += Sheet.ColumnPoints(c)
                 Next
                 Return w
             End Get
@@ -63,12 +63,7 @@ Namespace Excel
             Get
                 Dim h As Double = 0
                 For r As Integer = Row1 - 1 To Row2 - 1
-                    Dim row As IRow = S.GetRow(r)
-                    If row Is Nothing Then
-                        h += S.DefaultRowHeightInPoints
-                    ElseIf Not row.ZeroHeight Then
-                        h += row.HeightInPoints
-                    End If
+                    h += Sheet.RowPoints(r)
                 Next
                 Return h
             End Get
@@ -271,60 +266,76 @@ Namespace Excel
         End Property
     End Class
 
+    ''' <summary>A cell's font, or (made with no book) a shape text's font.</summary>
     Public Class Font
         Private ReadOnly _font As IFont
         Private ReadOnly _book As IWorkbook
+        Friend Bold, Italic, Strike As Boolean
+        Friend UnderlineStyle As Integer = -4142
+        Friend RgbColor As Integer
+        Private _name As String
+        Private _size As Double
 
         Friend Sub New(ByVal book As IWorkbook, ByVal style As ICellStyle)
             _book = book
+            If book Is Nothing Then Return
             _font = If(style Is Nothing, book.GetFontAt(0), style.GetFont(book))
+            _name = _font.FontName : _size = _font.FontHeightInPoints
+            Bold = _font.IsBold : Italic = _font.IsItalic : Strike = _font.IsStrikeout
+            Select Case _font.Underline
+                Case FontUnderlineType.Single : UnderlineStyle = 2
+                Case FontUnderlineType.Double : UnderlineStyle = -4119
+                Case FontUnderlineType.SingleAccounting : UnderlineStyle = 4
+                Case FontUnderlineType.DoubleAccounting : UnderlineStyle = 5
+            End Select
+            If TypeOf _font Is XSSFFont Then RgbColor = Colors.Rgb(CType(_font, XSSFFont).GetXSSFColor()) Else RgbColor = Colors.Indexed(book, _font.Color)
         End Sub
 
-        Public ReadOnly Property Name As String
+        Public Property Name As String
             Get
-                Return _font.FontName
+                Return _name
             End Get
+            Set(ByVal value As String)
+                _name = value
+            End Set
         End Property
 
-        Public ReadOnly Property Size As Double
+        Public Property Size As Double
             Get
-                Return _font.FontHeightInPoints
+                Return _size
             End Get
+            Set(ByVal value As Double)
+                _size = value
+            End Set
         End Property
 
         ''' <summary>As Japanese Excel names it: 標準, 太字, 斜体 or 太字 斜体.</summary>
         Public ReadOnly Property FontStyle As String
             Get
-                If _font.IsBold AndAlso _font.IsItalic Then Return "太字 斜体"
-                If _font.IsBold Then Return "太字"
-                If _font.IsItalic Then Return "斜体"
+                If Bold AndAlso Italic Then Return "太字 斜体"
+                If Bold Then Return "太字"
+                If Italic Then Return "斜体"
                 Return "標準"
             End Get
         End Property
 
+        ''' <summary>Red + 256 x green + 65536 x blue.</summary>
         Public ReadOnly Property Color As Integer
             Get
-                If TypeOf _font Is XSSFFont Then Return Colors.Rgb(CType(_font, XSSFFont).GetXSSFColor())
-                Return Colors.Indexed(_book, _font.Color)
+                Return RgbColor
             End Get
         End Property
 
         Public ReadOnly Property Strikethrough As Boolean
             Get
-                Return _font.IsStrikeout
+                Return Strike
             End Get
         End Property
 
         ''' <summary>XlUnderlineStyle: none -4142, single 2, double -4119, single accounting 4, double accounting 5.</summary>
         Public ReadOnly Property Underline As Integer
             Get
-                Select Case _font.Underline
-                    Case FontUnderlineType.Single : Return 2
-                    Case FontUnderlineType.Double : Return -4119
-                    Case FontUnderlineType.SingleAccounting : Return 4
-                    Case FontUnderlineType.DoubleAccounting : Return 5
-                End Select
-                Return -4142
+                Return UnderlineStyle
             End Get
         End Property
     End Class

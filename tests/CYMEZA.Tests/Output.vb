@@ -6,7 +6,8 @@ Module Output
     Function Sxf(ByVal file As String, ByVal feature As String) As List(Of String())
         Dim found As New List(Of String())
         For Each m As Match In Regex.Matches(IO.File.ReadAllText(file), "= " & feature & "\((.*)\)\r?\n")
-            found.Add(m.Groups(1).Value.Split(","c).Select(Function(a) a.Trim("'"c, "\"c)).ToArray())
+            ' Commas inside a list "(x0,x1,...)" do not separate arguments.
+            found.Add(Regex.Split(m.Groups(1).Value, ",(?![^(]*\))").Select(Function(a) a.Trim("'"c, "\"c)).ToArray())
         Next
         Return found
     End Function
