@@ -481,6 +481,8 @@ LABEL018:
         ' Excel open.
         If _progressCounter = 0 Or _listIndex = 6 Then
 
+            ' As at LABEL017, a temporary file that was never written does not stop the cleanup.
+            On Error Resume Next
             If INTAPURITA > -1 Then
 
                 If DxOutlineEnabled = 1 Then

@@ -37,6 +37,13 @@ Module FlowTests
         Check(HasNone(dir, "本二.sfc", "本二.dxf", "SXFTMP.tmp", "DXFTMP.tmp"), "second sheet not converted, temp files deleted")
     End Sub
 
+    Public Sub NoSheetChosenEndsTheProgram()
+        Dim dir As String = NewFolder()
+        TwoSheets(dir)
+        Check(RunChild("ConvertNothing", dir) = 0, "exit code")
+        Check(HasNone(dir, "本一.sfc", "本一.dxf", "SXFTMP.tmp", "DXFTMP.tmp"), "nothing converted")
+    End Sub
+
     Public Sub OverwriteWarningListsTheFilesAndOkGoesOn()
         Dim dir As String = NewFolder()
         TwoSheets(dir)

@@ -32,6 +32,14 @@ Module Scenarios
         Console.WriteLine("still running")
     End Sub
 
+    ''' <summary>Clicks Command1 with no sheet chosen.</summary>
+    Public Sub ConvertNothing(ByVal dir As String)
+        Dim f As CYMEZA.TextLayoutForm = StartForm()
+        OpenBook(f, dir, "本.xlsx")
+        Convert(f, {})
+        Console.WriteLine("still running")
+    End Sub
+
     ''' <summary>Clicks キャンセル on the progress window as soon as it shows during the first sheet.</summary>
     Public Sub CancelConversion(ByVal dir As String)
         Dim f As CYMEZA.TextLayoutForm = StartForm()
