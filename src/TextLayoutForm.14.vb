@@ -7,10 +7,8 @@ Partial Friend Class TextLayoutForm
         JobCount = 0 : JOBG = 0
         '使用範囲 A1から最終セルまで（無料版は FREEX 列 x FREEY 行まで）
         XMAX = 676 : YMAX = 32766
-        RANG1 = xlSheet.Cells.SpecialCells(XLLASTCELL).Address
-        CurrentLine = RANG1 : ParseCellReferenceText()
-        XK = CX1 : YK = CY1
-        XMAX = XK : YMAX = YK
+        CurrentLine = xlSheet.Cells.SpecialCells(XLLASTCELL).Address : ParseCellReferenceText()
+        XMAX = CX1 : YMAX = CY1
         If RENKA = 0 Then
             If XMAX > FREEX Then XMAX = FREEX
             If YMAX > FREEY Then YMAX = FREEY
