@@ -52,19 +52,13 @@ Namespace Excel
             End Get
         End Property
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return _books.Count
-            End Get
-        End Property
-
         ''' <summary>Reads an .xls or .xlsx file; the stand-in never writes it back.</summary>
         Public Function Open(ByVal Filename As String, Optional ByVal UpdateLinks As Object = Nothing, Optional ByVal [ReadOnly] As Object = Nothing) As Workbook
             Dim book As IWorkbook
             Using s As New FileStream(Filename.Replace("\"c, Path.DirectorySeparatorChar), FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
                 book = WorkbookFactory.Create(s)
             End Using
-            Dim w As New Workbook(book, Path.GetFileName(Filename))
+            Dim w As New Workbook(book)
             _books.Add(w)
             Return w
         End Function
@@ -80,11 +74,9 @@ Namespace Excel
     Public Class Workbook
         Friend ReadOnly Book As IWorkbook
         Private ReadOnly _sheets As Sheets
-        Public ReadOnly Property Name As String
 
-        Friend Sub New(ByVal book As IWorkbook, ByVal fileName As String)
+        Friend Sub New(ByVal book As IWorkbook)
             Me.Book = book
-            Name = fileName
             _sheets = New Sheets(Me)
         End Sub
 
@@ -110,10 +102,9 @@ Namespace Excel
             End Get
         End Property
 
-        ''' <summary>Index from 1, or a sheet's name.</summary>
+        ''' <summary>Index from 1.</summary>
         Default Public ReadOnly Property Item(ByVal Index As Object) As Worksheet
             Get
-                If TypeOf Index Is String Then Return _list.Find(Function(w) w.Name = CStr(Index))
                 Return _list(CInt(Index) - 1)
             End Get
         End Property

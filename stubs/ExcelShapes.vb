@@ -10,7 +10,6 @@ Imports NPOI.HSSF.UserModel
 Namespace Excel
 
     Public Class Shapes
-        Implements IEnumerable
         Private ReadOnly _list As New List(Of Shape)
         Private Shared ReadOnly A As XNamespace = "http://schemas.openxmlformats.org/drawingml/2006/main"
         Private Shared ReadOnly D As XNamespace = "http://schemas.openxmlformats.org/drawingml/2006/spreadsheetDrawing"
@@ -45,10 +44,6 @@ Namespace Excel
         ''' <summary>Index from 1.</summary>
         Public Function Item(ByVal Index As Object) As Shape
             Return _list(CInt(Index) - 1)
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return _list.GetEnumerator()
         End Function
 
         ' Excel's names for what a file leaves unnamed, by kind.
