@@ -176,6 +176,16 @@ Namespace Excel
             Return row.HeightInPoints
         End Function
 
+        ''' <summary>The left edge of column C (from 0), in points from the sheet's corner.</summary>
+        Friend Function ColumnLeft(ByVal c As Integer) As Double
+            Return Enumerable.Range(0, c).Sum(Function(i) ColumnPoints(i))
+        End Function
+
+        ''' <summary>The top edge of row R (from 0), in points from the sheet's corner.</summary>
+        Friend Function RowTop(ByVal r As Integer) As Double
+            Return Enumerable.Range(0, r).Sum(Function(i) RowPoints(i))
+        End Function
+
         Private _shapes As Shapes
 
         ''' <summary>The drawing objects of the sheet, read once.</summary>

@@ -195,35 +195,21 @@ Namespace Excel
         End Sub
 
         Private Shared Function CellX(ByVal ws As Worksheet, ByVal e As XElement) As Double
-            Dim col As Integer = CInt(e.Element(D + "col").Value), x As Double = 0
-            For c As Integer = 0 To col - 1
-                x += ws.ColumnPoints(c)
-            Next
-            Return x + CDbl(e.Element(D + "colOff").Value) / 12700
+            Return ws.ColumnLeft(CInt(e.Element(D + "col").Value)) + CDbl(e.Element(D + "colOff").Value) / 12700
         End Function
 
         Private Shared Function CellY(ByVal ws As Worksheet, ByVal e As XElement) As Double
-            Dim row As Integer = CInt(e.Element(D + "row").Value), y As Double = 0
-            For r As Integer = 0 To row - 1
-                y += ws.RowPoints(r)
-            Next
-            Return y + CDbl(e.Element(D + "rowOff").Value) / 12700
+            Return ws.RowTop(CInt(e.Element(D + "row").Value)) + CDbl(e.Element(D + "rowOff").Value) / 12700
         End Function
 
         Private Function FromHssf(ByVal ws As Worksheet, ByVal h As HSSFShape) As Shape
             Dim s As New Shape()
             Dim a As HSSFClientAnchor = CType(h.Anchor, HSSFClientAnchor)
-            Dim x1 As Double = 0, y1 As Double = 0, x2 As Double = 0, y2 As Double = 0
-            For c As Integer = 0 To a.Col2
-                Dim w As Double = ws.ColumnPoints(c)
-                If c < a.Col1 Then x1 += w Else If c = a.Col1 Then x1 += w * a.Dx1 / 1024
-                If c < a.Col2 Then x2 += w Else x2 += w * a.Dx2 / 1024
-            Next
-            For r As Integer = 0 To a.Row2
-                Dim rh As Double = ws.RowPoints(r)
-                If r < a.Row1 Then y1 += rh Else If r = a.Row1 Then y1 += rh * a.Dy1 / 256
-                If r < a.Row2 Then y2 += rh Else y2 += rh * a.Dy2 / 256
-            Next
+            ' Offsets are 1/1024 of the anchor's column and 1/256 of its row.
+            Dim x1 As Double = ws.ColumnLeft(a.Col1) + ws.ColumnPoints(a.Col1) * a.Dx1 / 1024
+            Dim x2 As Double = ws.ColumnLeft(a.Col2) + ws.ColumnPoints(a.Col2) * a.Dx2 / 1024
+            Dim y1 As Double = ws.RowTop(a.Row1) + ws.RowPoints(a.Row1) * a.Dy1 / 256
+            Dim y2 As Double = ws.RowTop(a.Row2) + ws.RowPoints(a.Row2) * a.Dy2 / 256
             s.Left = x1 : s.Top = y1 : s.Width = x2 - x1 : s.Height = y2 - y1
             s.Rotation = h.RotationDegree
             s.HorizontalFlip = If(a.IsHorizontallyFlipped OrElse h.IsFlipHorizontal, -1, 0)
