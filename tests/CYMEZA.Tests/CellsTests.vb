@@ -137,4 +137,18 @@ Module CellsTests
         Check(entities.Single(Function(e) e(1) = "斜め")(50) = "45", "rotated text angle")
         Check(entities.Single(Function(e) e(1) = "太")(8) = "LAYER3", "bold text layer")
     End Sub
+
+    ''' <summary>Run under the Japanese locale, as on Japanese Windows, a full-width character is as wide as two
+    ''' half-width ones.</summary>
+    Public Sub JapaneseTextIsTwiceAsWideAsLatinText()
+        Dim outputs As String = ConvertBook("全角.xlsx",
+            Sub(wb)
+                Dim sh As ISheet = Grid(wb, "表", 2, 1)
+                sh.SetColumnWidth(0, 256 * 20)
+                sh.GetRow(0).CreateCell(0).SetCellValue("あいう")
+                sh.GetRow(1).CreateCell(0).SetCellValue("abc")
+            End Sub)
+        Dim widths = Sxf(outputs & ".sfc", "text_string_feature").ToDictionary(Function(a) a(3), Function(a) Num(a(7)))
+        Check(Math.Abs(widths("あいう") - 2 * widths("abc")) < 0.15, $"widths: あいう {widths("あいう")}, abc {widths("abc")}")
+    End Sub
 End Module
