@@ -5,6 +5,7 @@ Module Harness
     Public Messages As New List(Of String)
     Private _answers As New Queue(Of DialogResult)
     Private WithEvents _timer As Timer
+    Private _folders As New List(Of String)
 
     Sub Check(ByVal condition As Boolean, ByVal what As String)
         If Not condition Then Throw New Exception(what)
@@ -13,8 +14,17 @@ Module Harness
     Function NewFolder() As String
         Dim d As String = Path.Combine(Path.GetTempPath(), "cymeza-" & Guid.NewGuid().ToString("N").Substring(0, 8))
         Directory.CreateDirectory(d)
+        _folders.Add(d)
         Return d
     End Function
+
+    ''' <summary>Deletes the folders that NewFolder made.</summary>
+    Sub DeleteFolders()
+        For Each d As String In _folders
+            If Directory.Exists(d) Then Directory.Delete(d, True)
+        Next
+        _folders.Clear()
+    End Sub
 
     ''' <summary>The program's main window, its default instance as the program starts it.</summary>
     Function StartForm() As CYMEZA.TextLayoutForm

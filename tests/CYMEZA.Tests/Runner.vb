@@ -27,6 +27,7 @@ Module Runner
                     Console.WriteLine("FAIL " & t.Name & "." & m.Name & ": " & ex.InnerException.ToString())
                 Finally
                     Harness.CloseForm()
+                    Harness.DeleteFolders()
                 End Try
             Next
         Next
