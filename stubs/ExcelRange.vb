@@ -355,7 +355,8 @@ Namespace Excel
         End Function
 
         Function [Of](ByVal book As IWorkbook, ByVal style As ICellStyle, ByVal side As BorderSide, ByVal index As Short) As Integer
-            If TypeOf style Is XSSFCellStyle AndAlso side <> BorderSide.DIAGONAL Then Return Rgb(CType(style, XSSFCellStyle).GetBorderColor(side))
+            Dim x As XSSFCellStyle = TryCast(style, XSSFCellStyle)
+            If x IsNot Nothing Then Return Rgb(If(side = BorderSide.DIAGONAL, x.DiagonalBorderXSSFColor, x.GetBorderColor(side)))
             Return Indexed(book, index)
         End Function
     End Module

@@ -82,6 +82,7 @@ Module CellsTests
                 Styled(sh, 2, 7, Sub(st)
                                      st.BorderDiagonalLineStyle = BorderStyle.Thin
                                      st.BorderDiagonal = BorderDiagonal.Backward
+                                     CType(st, NPOI.XSSF.UserModel.XSSFCellStyle).SetDiagonalBorderColor(New NPOI.XSSF.UserModel.XSSFColor(New Byte() {255, 0, 0}))
                                  End Sub)
                 Styled(sh, 1, 10, Sub(st) st.BorderTop = BorderStyle.Thin)
                 Styled(sh, 11, 2, Sub(st) st.BorderTop = BorderStyle.Thin)
@@ -91,11 +92,11 @@ Module CellsTests
             Line(X(1), Y(4), X(2), Y(4), 1, 4, 1),
             Line(X(4), Y(5), X(5), Y(5), 2, 2, 1),
             Line(X(6), Y(7), X(6), Y(8), 1, 2, 2),
-            Line(X(7), Y(2), X(8), Y(3), 1, 2, 1))
+            Line(X(7), Y(2), X(8), Y(3), 1, 2, 2))
         Dim dashed = Dxf(outputs & ".dxf", "LINE").Single(Function(e) e.ContainsKey(6))
         Check(dashed(6) = "HIDDEN" AndAlso Near({Num(dashed(10)), Num(dashed(20)), Num(dashed(11))}, {X(4), Y(5), X(5)}), "DXF dashed line")
-        Dim red = Dxf(outputs & ".dxf", "LINE").Single(Function(e) e(62) = "1")
-        Check(Near({Num(red(10)), Num(red(20)), Num(red(11)), Num(red(21))}, {X(6), Y(7), X(6), Y(8)}), "DXF red line")
+        Dim red = Dxf(outputs & ".dxf", "LINE").Where(Function(e) e(62) = "1").Select(Function(e) {Num(e(10)), Num(e(20)), Num(e(11)), Num(e(21))}).ToList()
+        Check(red.Count = 2 AndAlso red.Any(Function(l) Near(l, {X(6), Y(7), X(6), Y(8)})) AndAlso red.Any(Function(l) Near(l, {X(7), Y(2), X(8), Y(3)})), "DXF red lines")
     End Sub
 
     Public Sub CellTextsBecomeTextFeatures()
