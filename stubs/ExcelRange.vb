@@ -91,11 +91,14 @@ Namespace Excel
             Return S.GetColumnStyle(c - 1)
         End Function
 
-        ''' <summary>The text as Excel shows it.</summary>
+        ''' <summary>The text as Japanese Excel shows it: the built-in dates 14 and 22 read "yyyy/m/d" there.</summary>
         Public ReadOnly Property Text As String
             Get
                 If Cell Is Nothing Then Return ""
-                Return New DataFormatter().FormatCellValue(Cell, Sheet.Parent.Book.GetCreationHelper().CreateFormulaEvaluator())
+                Dim shown As New DataFormatter()
+                shown.AddFormat(BuiltinFormats.GetBuiltinFormat(14), New SimpleDateFormat("yyyy'/'M'/'d"))
+                shown.AddFormat(BuiltinFormats.GetBuiltinFormat(22), New SimpleDateFormat("yyyy'/'M'/'d H:mm"))
+                Return shown.FormatCellValue(Cell, Sheet.Parent.Book.GetCreationHelper().CreateFormulaEvaluator())
             End Get
         End Property
 

@@ -114,6 +114,7 @@ Module CellsTests
                 Styled(sh, 7, 0, Sub(st) st.WrapText = True).SetCellValue("折り返しの長い文")
                 sh.GetRow(8).CreateCell(0).SetCellValue("ABCDEFGHIJKLMNO")
                 sh.GetRow(9).CreateCell(0).SetCellValue(1.5)
+                Styled(sh, 9, 1, Sub(st) st.DataFormat = 14).SetCellValue(New DateTime(2026, 12, 15))
             End Sub)
         ' text, x, y, anchor (1 bottom left, 2 bottom centre, 3 bottom right, 7 top left), angle, layer, direction
         Dim texts = Sxf(outputs & ".sfc", "text_string_feature").Select(Function(a) $"{a(3)} {Num(a(4)):0.0} {Num(a(5)):0.0} {a(11)} {Num(a(9)):0} {a(0)} {a(12)}").ToList()
@@ -128,10 +129,11 @@ Module CellsTests
         For Each e As String In expected
             Check(texts.Contains(e), "no text " & e & " in: " & String.Join(" | ", texts))
         Next
-        Dim wrapped As String() = texts.Skip(7).Take(texts.Count - 9).Select(Function(t) t.Split(" "c)(0)).ToArray()
+        Dim wrapped As String() = texts.Skip(7).Take(texts.Count - 10).Select(Function(t) t.Split(" "c)(0)).ToArray()
         Check(wrapped.Length > 1 AndAlso String.Concat(wrapped) = "折り返しの長い文", "wrapped over lines")
         Check(texts.Any(Function(t) t.StartsWith("ABCDEFGHIJ ")), "long text cut at 10 characters")
         Check(texts.Any(Function(t) t.StartsWith("1.5 ") AndAlso t.Split(" "c)(3) = "3"), "a number is right aligned")
+        Check(texts.Any(Function(t) t.StartsWith("2026/12/15 ")), "a date as Japanese Excel shows it: " & String.Join(" | ", texts))
         Dim entities = Dxf(outputs & ".dxf", "TEXT")
         Check(entities.Count = texts.Count, "one TEXT entity a text")
         Check(entities.Single(Function(e) e(1) = "縦書き")(7) = "VTEXT", "vertical text style")
