@@ -236,9 +236,9 @@ LABEL021:
 
     Private Sub file1_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles File1.SelectedIndexChanged
         WORKFILE = File1.FileName
-        ' Counts the characters after the first dot: "book.xlsx" gives 9 - 5 = 4, a format older
-        ' Excel cannot open. A name with extra dots such as "a.b.xls" gives 5 as well.
-        CurrentIndex = Len(WORKFILE) - InStr(WORKFILE, ".")
+        ' Counts the characters after the last dot: "book.xlsx" gives 9 - 5 = 4, a format older
+        ' Excel cannot open, and "a.b.xls" gives 3.
+        CurrentIndex = Len(WORKFILE) - InStrRev(WORKFILE, ".")
         If CurrentIndex > 3 And _excelVersion < 12 Then '2007 trial
             List1.Items.Clear()
             List1.Items.Add("")
@@ -251,12 +251,12 @@ LABEL021:
             List1.SelectionMode = Windows.Forms.SelectionMode.MultiExtended
         End If
 
-        xlApp.Quit()
+        xlApp.Workbooks.Close()
         xlBook = xlApp.Workbooks.Open(RDIR & WORKFILE, ReadOnly:=True)
 
         GOKAN = Len(WORKFILE)
-        WORKFILE = VB.Left(WORKFILE, InStr(WORKFILE, ".") - 1)
-        ' WORKFILE now ends before the first dot, so this difference is the extension length with
+        WORKFILE = VB.Left(WORKFILE, InStrRev(WORKFILE, ".") - 1)
+        ' WORKFILE now ends before the last dot, so this difference is the extension length with
         ' its dot: 4 for ".xls".
         If GOKAN - Len(WORKFILE) = 4 Then
             GOKAN = 0

@@ -32,15 +32,18 @@ Namespace Excel
             End Get
         End Property
 
-        ''' <summary>Closes every workbook without saving.</summary>
+        ''' <summary>Closes every workbook without saving and ends Excel: a later Open fails, as the
+        ''' real Excel, once quit, no longer answers.</summary>
         Public Sub Quit()
-            _workbooks.CloseAll()
+            _workbooks.Close()
+            _workbooks.HasQuit = True
         End Sub
     End Class
 
     Public Class Workbooks
         Private ReadOnly _books As New List(Of Workbook)
         Friend ReadOnly Application As Application
+        Friend HasQuit As Boolean
 
         Friend Sub New(ByVal app As Application)
             Application = app
@@ -54,6 +57,7 @@ Namespace Excel
 
         ''' <summary>Reads an .xls or .xlsx file; the stand-in never writes it back.</summary>
         Public Function Open(ByVal Filename As String, Optional ByVal UpdateLinks As Object = Nothing, Optional ByVal [ReadOnly] As Object = Nothing) As Workbook
+            If HasQuit Then Throw New COMException("The object invoked has disconnected from its clients.", &H80010108)
             Dim book As IWorkbook
             Using s As New FileStream(Filename.Replace("\"c, Path.DirectorySeparatorChar), FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
                 book = WorkbookFactory.Create(s)
@@ -63,7 +67,8 @@ Namespace Excel
             Return w
         End Function
 
-        Friend Sub CloseAll()
+        ''' <summary>Closes every open workbook.</summary>
+        Public Sub Close()
             For Each b As Workbook In _books
                 b.Book.Close()
             Next

@@ -13,12 +13,17 @@ Module FlowTests
     Public Sub NoKeepsTheWindowOpenAndClosingItDeletesTheTempFiles()
         Dim dir As String = NewFolder()
         TwoSheets(dir)
+        TwoSheets(dir, "本.第2版.xls")
         Dim f As CYMEZA.TextLayoutForm = StartForm()
         OpenBook(f, dir, "本.xlsx")
         Convert(f, {DialogResult.No}, "一", "二")
         Check(Messages.Count = 1 AndAlso Messages(0).Contains("変換が完了しました") AndAlso Messages(0).Contains("プログラムを終了しますか？"), "end message: " & String.Join("|", Messages))
         Check(Has(dir, "本一.sfc", "本一.dxf", "本二.sfc", "本二.dxf", "SXFTMP.tmp", "DXFTMP.tmp"), "outputs and temp files")
         Check(f.Visible AndAlso f.Enabled AndAlso f.Text3.Text = "" AndAlso f.Text4.Text = "", "window open and ready")
+        ' Another book, whose name has a dot of its own, in the same window.
+        OpenBook(f, dir, "本.第2版.xls")
+        Convert(f, {DialogResult.OK, DialogResult.No}, "二")
+        Check(Has(dir, "本.第2版二.sfc", "本.第2版二.dxf"), "outputs of the second book")
         f.Close()
         Check(HasNone(dir, "SXFTMP.tmp", "DXFTMP.tmp"), "closing the window deletes the temp files")
     End Sub

@@ -14,8 +14,8 @@ Module Scenarios
     End Function
 
     ''' <summary>Two sheets with a bordered, written cell each.</summary>
-    Sub TwoSheets(ByVal dir As String)
-        Books.Save(dir, "本.xlsx", Sub(wb)
+    Sub TwoSheets(ByVal dir As String, Optional ByVal book As String = "本.xlsx")
+        Books.Save(dir, book, Sub(wb)
                                       For Each name As String In {"一", "二"}
                                           Dim sh As ISheet = Grid(wb, name, 3, 3)
                                           CellRuleTests.Box(sh, 1, 1)
