@@ -257,7 +257,7 @@ Bottom:
 
         RETSTR = Str(SEI)
 
-        If SEI > 0 Then RETSTR = Right(RETSTR, Len(RETSTR) - 1)
+        If SEI >= 0 Then RETSTR = Right(RETSTR, Len(RETSTR) - 1)
 
         SEITXT = RETSTR
 

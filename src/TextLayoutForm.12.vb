@@ -214,6 +214,7 @@ MSHITAX:
             GOSUBPOLY2()
             LineCapState = SavedLineCap : _closedFlag = 0 : NURIC = 0
         End If
+        LineWeightIndex = SavedSegmentWeight : DxWeight = SavedDxWeight
 
         Exit Sub
 

@@ -528,7 +528,7 @@ Partial Friend Class TextLayoutForm
 			If Math.Abs(_arcEndAngle) < 1 Then
 			ElseIf Math.Abs(_arcEndAngle) > 89 And Math.Abs(_arcEndAngle) < 91 Then 
 			ElseIf Math.Abs(_arcEndAngle) > 179 And Math.Abs(_arcEndAngle) < 181 Then 
-			ElseIf Math.Abs(_arcEndAngle) > 269 And Math.Abs(_arcEndAngle) < 1 Then 
+			ElseIf Math.Abs(_arcEndAngle) > 269 And Math.Abs(_arcEndAngle) < 271 Then 
 			Else
 				_scratchOne = Math.Abs(Math.Tan(_arcEndAngle * Math.PI / 180#))
 				_arcEndAngle = Math.Round(Math.Atan(_scratchOne / CharAdvance) * 180.0! / Math.PI, 2)

@@ -317,6 +317,7 @@ L1:
 							If InStr(_fieldValues(2), "全て") > 0 Then GOSUBSUBETE()
 							PRFONTN = PRFONTN + 1
 							PRFONT(0, PRFONTN) = _fieldValues(2)
+							If _fieldCount < 3 Then _fieldValues(3) = ""
 							PRFONT(1, PRFONTN) = _fieldValues(3)
 							
 						End If

@@ -35,7 +35,7 @@ Partial Friend Class TextLayoutForm
                     CurrentLine = KETU(_dxfVertexIndex, Y) : ParseRangeAddress()
                 End If
                 ZOKU = CE(0, CX1, CY1) + 32768
-                If ZOKU = 0 Or _dxfVertexIndex > XMAX Then StateIndex = 0 Else GOSUBLINECE() : StateIndex = 1
+                If ZOKU = 0 Or ZOKU = 32768 Or _dxfVertexIndex > XMAX Then StateIndex = 0 Else GOSUBLINECE() : StateIndex = 1
 Touroku1:
                 ' SW1 is 1 while a run is open. StateIndex is 1 when this edge has a border.
                 If SW1 = 0 And StateIndex = 0 Then GoTo Next_X1
@@ -92,7 +92,7 @@ Next_Y:
                     CurrentLine = KETU(_dxfVertexIndex, Y) : ParseRangeAddress()
                 End If
                 ZOKU = CE(1, CX1, CY1) + 32768
-                If ZOKU = 0 Or Y > YMAX Then StateIndex = 0 Else GOSUBLINECE() : StateIndex = 1
+                If ZOKU = 0 Or ZOKU = 32768 Or Y > YMAX Then StateIndex = 0 Else GOSUBLINECE() : StateIndex = 1
 Next_Y1:
                 If SW1 = 0 And StateIndex = 0 Then GoTo Next_Y2
                 If StateIndex > SW1 Then

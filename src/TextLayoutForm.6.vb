@@ -149,7 +149,7 @@ Partial Friend Class TextLayoutForm
                         BoxRight = XEA - FURITH / COSKAI - (XEA - XBA) / TGYON * (TextGroupCount - 1)
                         BoxLeft = BoxRight - (XEA - XBA) / TGYON
                         TextContent = TBUN(TextGroupCount)
-                        GOSUBTEXPYOKO() '文字データを写像する
+                        GOSUBTEXPTATE() '文字データを写像する
                     Next TextGroupCount
                 Else
                     '中央配置

@@ -351,7 +351,9 @@ LL:
         StartX2 = EndX
         StartY2 = EndY - TLEN * COSKAI
 
-
+        If FigureFlag = 1 Then
+            Exit Sub
+        End If
         If RotationAngle > 0 Then
             EndX = EndX + TLEN * SINKAI
         End If
@@ -709,7 +711,7 @@ SEGOUT:
 
         End If
         If TATE = 1 Then
-            StartX2 = CenterX + TextWidth / 2 * COSKAI
+            StartX2 = CenterX + TextHeight / 2 * COSKAI
             StartY2 = CenterY - TextHeight / 2 * SINKAI
             EndX = TextEndX + TextHeight / 2 * COSKAI
             EndY = TextEndY - TextHeight / 2 * SINKAI
@@ -729,7 +731,7 @@ SEGOUT:
         '段間隔２６０％詳細図対応11/04/03
 
         CellOffsetX = CellOffsetX * TextHeight / TLEN
-        CellOffsetX = CellOffsetX * TextHeight / TLEN
+        DYCL = DYCL * TextHeight / TLEN
 
         CurrentFont = FURIFONT
         ColourCount = FURICOL

@@ -120,9 +120,8 @@ ScanPoints:
 			If NURIC > 0 Then GoTo WriteFeature
 			LineWeightIndex = 1
 		End If
-		For CurrentIndex = 1 To PointCount - 1
-			' Removes the later of two equal neighbouring points and rescans from the start. The
-			' pair at indexes 0 and 1 is never compared.
+		For CurrentIndex = 0 To PointCount - 1
+			' Removes the later of two equal neighbouring points and rescans from the start.
 			If PointsX(CurrentIndex) = PointsX(CurrentIndex + 1) And PointsY(CurrentIndex) = PointsY(CurrentIndex + 1) Then
 				For CutLayerCount = CurrentIndex + 1 To PointCount - 1
 					PointsX(CutLayerCount) = PointsX(CutLayerCount + 1)

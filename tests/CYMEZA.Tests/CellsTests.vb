@@ -113,6 +113,14 @@ Module CellsTests
                 Styled(sh, 6, 0, Sub(st) st.Rotation = 45).SetCellValue("斜め")
                 Styled(sh, 7, 0, Sub(st) st.WrapText = True).SetCellValue("折り返しの長い文")
                 sh.GetRow(8).CreateCell(0).SetCellValue("ABCDEFGHIJKLMNO")
+                Dim underlined As IFont = wb.CreateFont() : underlined.Underline = FontUnderlineType.Single
+                Styled(sh, 8, 2, Sub(st)
+                                     st.Rotation = 255 : st.ShrinkToFit = True : st.SetFont(underlined)
+                                 End Sub).SetCellValue("縮めた下線付き")
+                Dim struck As IFont = wb.CreateFont() : struck.IsStrikeout = True
+                Styled(sh, 9, 2, Sub(st)
+                                     st.Rotation = 255 : st.Alignment = HorizontalAlignment.Distributed : st.SetFont(struck)
+                                 End Sub).SetCellValue("均等")
                 sh.GetRow(9).CreateCell(0).SetCellValue(1.5)
                 Styled(sh, 9, 1, Sub(st) st.DataFormat = 14).SetCellValue(New DateTime(2026, 12, 15))
             End Sub)
@@ -129,11 +137,13 @@ Module CellsTests
         For Each e As String In expected
             Check(texts.Contains(e), "no text " & e & " in: " & String.Join(" | ", texts))
         Next
-        Dim wrapped As String() = texts.Skip(7).Take(texts.Count - 10).Select(Function(t) t.Split(" "c)(0)).ToArray()
+        Dim wrapped As String() = texts.Skip(7).TakeWhile(Function(t) Not t.StartsWith("ABCDEFGHIJ")).Select(Function(t) t.Split(" "c)(0)).ToArray()
         Check(wrapped.Length > 1 AndAlso String.Concat(wrapped) = "折り返しの長い文", "wrapped over lines")
         Check(texts.Any(Function(t) t.StartsWith("ABCDEFGHIJ ")), "long text cut at 10 characters")
         Check(texts.Any(Function(t) t.StartsWith("1.5 ") AndAlso t.Split(" "c)(3) = "3"), "a number is right aligned")
         Check(texts.Any(Function(t) t.StartsWith("2026/12/15 ")), "a date as Japanese Excel shows it: " & String.Join(" | ", texts))
+        Dim upright = Lines(outputs).Where(Function(l) Math.Abs(l(0) - l(2)) < 0.01)
+        Check(upright.Count = 2 AndAlso Lines(outputs).Count = 2, "the underline of shrunk vertical text and the strike line of distributed vertical text run along them: " & String.Join(" | ", Lines(outputs).Select(Function(l) String.Join(",", l))))
         Dim entities = Dxf(outputs & ".dxf", "TEXT")
         Check(entities.Count = texts.Count, "one TEXT entity a text")
         Check(entities.Single(Function(e) e(1) = "縦書き")(7) = "VTEXT", "vertical text style")
