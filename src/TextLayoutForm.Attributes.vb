@@ -12,10 +12,10 @@ Partial Friend Class TextLayoutForm
         If StyleType = 1 Then
             LineWriteMode = 1
         End If
-        If StyleType = XLEDGERIGHT Then
+        If StyleType = 10 Then
             LineWriteMode = 7
         End If
-        If StyleType = XLLASTCELL Then
+        If StyleType = 11 Then
             LineWriteMode = 7
         End If
         If StyleType = 4 Then
@@ -175,19 +175,19 @@ Partial Friend Class TextLayoutForm
             Exit Sub
         End If
         If _colorValue = 8388800 Then
-            ColourCount = XLEDGERIGHT - 1
+            ColourCount = 9
             Exit Sub
         End If
         If _colorValue = 4227264 Then
-            ColourCount = XLEDGERIGHT
+            ColourCount = 10
             Exit Sub
         End If
         If _colorValue = 33023 Then
-            ColourCount = XLLASTCELL
+            ColourCount = 11
             Exit Sub
         End If
         If _colorValue = 8437888 Then
-            ColourCount = XLLASTCELL + 1
+            ColourCount = 12
             Exit Sub
         End If
         If _colorValue = 16744448 Then
@@ -294,9 +294,7 @@ Partial Friend Class TextLayoutForm
         If PlacementRow = 2 Then DxStartX = DxEndX + CellOffsetX : DxStartY = DxEndY + DYCL
         If PlacementRow = 1 Then DxStartX = DxEndX + CellOffsetX / 2 : DxStartY = DxEndY + DYCL / 2
         If PlacementRow = 4 Then DxStartX = DxEndX + CellOffsetX / 2 : DxStartY = DxEndY + DYCL / 2
-        ' XLEDGERIGHT is 10, the DXF group code for the first X, so changing the constant changes
-        ' the group written.
-        GroupCode = XLEDGERIGHT
+        GroupCode = 10
         DrawX = DxStartX
         WriteDxfX()
         GroupCode = 20
@@ -338,7 +336,7 @@ Partial Friend Class TextLayoutForm
         If TEXITA = 1 Then
             GroupCode = 51
             ' Oblique angle 15; the newer vertical path writes -15.
-            ScratchShort = XLEDGERIGHT + 5
+            ScratchShort = 15
             WriteGroupInteger(GroupCode, ScratchShort)
         End If
         ' A non-empty AUTOFON(1) overrides the style table. TATE*3+1 picks slot 1 for horizontal
@@ -416,7 +414,7 @@ A400:
             WriteGroupReal(GroupCode, Angle)
             If TEXITA = 1 Then
                 GroupCode = 51
-                ScratchShort = XLEDGERIGHT + 5
+                ScratchShort = 15
                 WriteGroupInteger(GroupCode, ScratchShort)
             End If
             If AUTOFON(1) <> "" Then

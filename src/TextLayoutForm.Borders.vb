@@ -409,27 +409,27 @@ Routine:
     ''' </summary>
     Private Sub GOSUBTATEKAI()
         If Microsoft.VisualBasic.Left(CurrentFont, 1) = "@" Then
-            If RotationAngle = -4170 Then
+            If RotationAngle = XLDOWNWARD Then
                 RotationAngle = 0 : TATE = 1 : Exit Sub
             End If
-            If RotationAngle = -4171 Then
+            If RotationAngle = XLUPWARD Then
                 RotationAngle = 180 : TATE = 1 : Exit Sub
             End If
-            If RotationAngle = -4128 Then
+            If RotationAngle = XLHORIZONTAL Then
                 RotationAngle = 90 : TATE = 1 : Exit Sub
             End If
-            If RotationAngle = -4166 Then
+            If RotationAngle = XLVERTICAL Then
                 RotationAngle = -90 : TATE = 0 : Exit Sub
             End If
         End If
         ' Without an "@" font, this code means vertical text at angle 0.
-        If RotationAngle = -4166 Then
+        If RotationAngle = XLVERTICAL Then
             RotationAngle = 0 : TATE = 1 : Exit Sub
         End If
         TATE = 0
-        If RotationAngle = -4128 Then RotationAngle = 0 : Exit Sub
-        If RotationAngle = -4171 Then RotationAngle = 90 : Exit Sub
-        If RotationAngle = -4170 Then RotationAngle = -90 : Exit Sub
+        If RotationAngle = XLHORIZONTAL Then RotationAngle = 0 : Exit Sub
+        If RotationAngle = XLUPWARD Then RotationAngle = 90 : Exit Sub
+        If RotationAngle = XLDOWNWARD Then RotationAngle = -90 : Exit Sub
         ' This test must come after the code mappings, because the codes lie outside ±180 and
         ' would be reset to 0.
         If -180 > RotationAngle Or RotationAngle > 180 Then RotationAngle = 0

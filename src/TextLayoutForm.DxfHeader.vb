@@ -201,7 +201,7 @@ Dos4:
 			PrintLine(2, 2)
 			PrintLine(2, "LAYER")
 			PrintLine(2, 70)
-			PrintLine(2, XLEDGERIGHT)
+			PrintLine(2, 10)
 			
 			For CurrentIndex = 1 To LayerCount
 				WriteLayerTable(LayerNames(LAYX(CurrentIndex)))

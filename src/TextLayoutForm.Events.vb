@@ -419,7 +419,7 @@ LABEL011:
 
                 ' Cycles the progress bar through 1 to 10 marks: after 10, 10 Mod 10 + 1 gives 1
                 ' again. Any value above 0 afterwards means at least one sheet was converted.
-                _progressCounter = _progressCounter Mod XLEDGERIGHT + 1
+                _progressCounter = _progressCounter Mod 10 + 1
                 Text3.Text = New String("■", _progressCounter)
                 Text4.Text = ""
                 SHNAME = List1.Items(_listIndex - 1).ToString

@@ -296,7 +296,7 @@ L1:
 									
 									' LAYER10 to LAYER18 are tried only when no other key has
 									' matched.
-									For CurrentIndex = XLEDGERIGHT To 18
+									For CurrentIndex = 10 To 18
 										_lookupKey = "LAYER" & Format(CurrentIndex, "#")
 										If CurrentLine = _lookupKey Then
 											LayerNames(CurrentIndex) = _fieldValues(2)

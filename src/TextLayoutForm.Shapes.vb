@@ -32,7 +32,7 @@ Partial Friend Class TextLayoutForm
                 GOSUBLIN()
             ElseIf (Strings.Left(OBJ, 2) = "線 " Or Strings.Left(OBJ, 2) = "矢印") And OBJTYPE = -2 Then
                 GOSUBLIN()
-            ElseIf Strings.Left(OBJ, XLEDGERIGHT) = "Straight C" Then
+            ElseIf Strings.Left(OBJ, 10) = "Straight C" Then
                 GOSUBLIN()
             ElseIf Strings.Left(OBJ, 3) = "Arc" Then
                 GOSUBMITAIOUENKO()

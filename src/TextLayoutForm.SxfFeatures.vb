@@ -5,8 +5,8 @@ Partial Friend Class TextLayoutForm
 
         ' This must run before the LAYCUT numbering below, so these layers get a number even when
         ' TEIGICUT drops unused layers.
-        ComponentUsage(0, LAYX(XLEDGERIGHT)) = 1 '2003.12.12
-        ComponentUsage(0, LAYX(XLLASTCELL)) = 1 '2004.1.20
+        ComponentUsage(0, LAYX(10)) = 1 '2003.12.12
+        ComponentUsage(0, LAYX(11)) = 1 '2004.1.20
 
         ' Kept layers are renumbered 1..n with no gaps. Example: with TEIGICUT set and only layers
         ' 2 and 5 used, LAYCUT(2)=1 and LAYCUT(5)=2. With TEIGICUT = 0, LAYCUT(i) = i.
@@ -147,10 +147,10 @@ Partial Friend Class TextLayoutForm
                     Next CurrentIndex
                     GMAIN = GMAIN & ")')"
                     If ONURI = 1 Then
-                        GMAIN = "fill_area_style_hatching_feature(" & FormatQuotedInteger(LAYCUT(XLLASTCELL)) & ",'1','(" & SEITXT(NURILC) & ",1,2,0.000000,0.000000," & FormatMultiplier(Scale * 1.5) & ",45.0000000000000)'," & GMAIN '.5.5
+                        GMAIN = "fill_area_style_hatching_feature(" & FormatQuotedInteger(LAYCUT(11)) & ",'1','(" & SEITXT(NURILC) & ",1,2,0.000000,0.000000," & FormatMultiplier(Scale * 1.5) & ",45.0000000000000)'," & GMAIN '.5.5
                     End If
-                    If NURISW = 2 And ONURI = 0 Then GMAIN = "fill_area_style_hatching_feature(" & FormatQuotedInteger(LAYCUT(XLEDGERIGHT)) & ",'1','(" & SEITXT(NURILC) & ",1,2,0.000000,0.000000," & FormatMultiplier(Scale / 2) & ",45.0000000000000)'," & GMAIN '.5.5
-                    If NURISW = 1 And ONURI = 0 Then GMAIN = "fill_area_style_colour_feature(" & FormatQuotedInteger(LAYCUT(XLEDGERIGHT)) & "," & FormatQuotedInteger(NURILC) & "," & GMAIN
+                    If NURISW = 2 And ONURI = 0 Then GMAIN = "fill_area_style_hatching_feature(" & FormatQuotedInteger(LAYCUT(10)) & ",'1','(" & SEITXT(NURILC) & ",1,2,0.000000,0.000000," & FormatMultiplier(Scale / 2) & ",45.0000000000000)'," & GMAIN '.5.5
+                    If NURISW = 1 And ONURI = 0 Then GMAIN = "fill_area_style_colour_feature(" & FormatQuotedInteger(LAYCUT(10)) & "," & FormatQuotedInteger(NURILC) & "," & GMAIN
                     ' This resets the count so the next NURI record starts a new group at 0.
                     NAKANUKI = -1
                     Call WriteFeatureLine()

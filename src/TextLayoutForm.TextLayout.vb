@@ -310,7 +310,7 @@ Partial Friend Class TextLayoutForm
                 ' A break code, real or pretended at the end of the text, is skipped so it does
                 ' not open the next line. After a width overflow, CurrentIndex stays on the
                 ' overflowing character, which then starts the next line.
-                If CharCode = XLEDGERIGHT Then '改行コードの時
+                If CharCode = 10 Then '改行コードの時
                     CurrentIndex = CurrentIndex + 1
                     '次行との間における改行コードの処理
                     If (TATE = 0 And AlignX = 3) Or (TATE = 1 And AlignY = 3) Then
@@ -392,11 +392,11 @@ Partial Friend Class TextLayoutForm
             LengthFactorA = LengthFactorA + CharFactorA
             '文字列長さ
             If (LengthFactorA * MPICH - CharFactorA * (MPICH - 1)) * TextWidth > WLEN And TXTKAI <> 0 And ASIZE = 0 And TXTFIT = 0 Then Exit Sub
-            If CharCode = XLEDGERIGHT Then Exit Sub '改行コードの場合、ここで終了
+            If CharCode = 10 Then Exit Sub '改行コードの場合、ここで終了
         Next CurrentIndex
         ' Reaching the end is reported as a break code, so the caller skips past the last
         ' character and its loop ends.
-        CharCode = XLEDGERIGHT '文字列を行最後まで調べた時（改行コードの擬制）
+        CharCode = 10 '文字列を行最後まで調べた時（改行コードの擬制）
         CharFactorA = 0.5
     End Sub
 
@@ -410,7 +410,7 @@ Partial Friend Class TextLayoutForm
             LengthFactorA = LengthFactorA + CharFactorA
             '文字列長さ
             If LengthFactorA * TextHeight > WLEN And TXTKAI <> 0 And ASIZE = 0 Then Exit Sub
-            If CharCode = XLEDGERIGHT Then Exit Sub '改行コードの場合、ここで終了
+            If CharCode = 10 Then Exit Sub '改行コードの場合、ここで終了
         Next CurrentIndex
         CharFactorA = 0
     End Sub

@@ -640,11 +640,11 @@ SEGOUT:
             SDTEX = ""
             GoTo NEXTCHAR
         End If
-        ' OUTLY is parked in MeasureOnlySaved while the strike and underline are written as
-        ' XLLASTCELL. It must be restored before MeasureOnlySaved is reused to hold FigureFlag;
+        ' OUTLY is parked in MeasureOnlySaved while the strike and underline are written on layer
+        ' 11. It must be restored before MeasureOnlySaved is reused to hold FigureFlag;
         ' swapping these steps would lose OUTLY.
         MeasureOnlySaved = OUTLY
-        OUTLY = XLLASTCELL
+        OUTLY = 11
         If StrikeFlag > 0 Then
             Call GOSUBTXTSTR()
         End If
@@ -881,7 +881,7 @@ SEGOUT:
         ' one: 0.5 for codes 1 to 255, 1 otherwise, skipping code 10.
         For CurrentIndex = FURIMT + 1 To FURINO(0, FURIMC) - 1
             CharCode = Asc(Mid(TEXA, CurrentIndex, 1))
-            If Not (CharCode = XLEDGERIGHT) Then
+            If Not (CharCode = 10) Then
                 If 0 < CharCode And CharCode < &H100 Then
                     CharAdvance = 0.5
                 Else

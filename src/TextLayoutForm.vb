@@ -233,10 +233,6 @@ Partial Class TextLayoutForm
     Public Const XLMEDIUM As Integer = -4138
     Public Const XLHIRAGANA As Integer = 2
 
-    ''' <summary>
-    ''' XLLASTCELL also sizes _fieldValues and LineWeightStrings as 0 to XLLASTCELL - 1, which gives
-    ''' 11 slots. Changing this value resizes both arrays.
-    ''' </summary>
     Public Const XLLASTCELL As Integer = 11
 
     Private CANCELMEMO As Short
@@ -265,7 +261,7 @@ Partial Class TextLayoutForm
     Private _lookupKey As String
     Private CurrentLine As String
     Private GALL As String
-    Private _fieldValues(XLLASTCELL - 1) As String
+    Private _fieldValues(10) As String
     Private _fieldCount As Short
     Private _commaPosition As Short
     Private _outputTypeCount As Short
@@ -371,7 +367,7 @@ Partial Class TextLayoutForm
     Private DxfLineStyleCodes(8) As Short
     Private DxfLineNames(8) As String
     Private _dxfLineStyle As String
-    Private LineWeightStrings(XLLASTCELL - 1) As String
+    Private LineWeightStrings(10) As String
     Private WEI1 As Short
     Private Weight As Short
     Private LineWeightIndex As Short
