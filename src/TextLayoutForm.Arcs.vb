@@ -484,8 +484,8 @@ Partial Friend Class TextLayoutForm
 		ARCR = 0
 		' ARCR is the mean radius over ten angles, from the start up to nine tenths of the sweep.
 		' It is taken before zero radii are replaced.
-		For _dxfVertexIndex = 0 To 9
-			ARCR = ARCR + Math.Sqrt((ARCRX * Math.Cos((_arcStartAngle + _arcSweep / 10 * _dxfVertexIndex) * Math.PI / 180)) ^ 2 + (ARCRY * Math.Sin((_arcStartAngle + _arcSweep / 10 * _dxfVertexIndex) * Math.PI / 180)) ^ 2) / 10
+		For X = 0 To 9
+			ARCR = ARCR + Math.Sqrt((ARCRX * Math.Cos((_arcStartAngle + _arcSweep / 10 * X) * Math.PI / 180)) ^ 2 + (ARCRY * Math.Sin((_arcStartAngle + _arcSweep / 10 * X) * Math.PI / 180)) ^ 2) / 10
 		Next 
 		
 		' A zero radius becomes Scale / 10000 so that the ratios below never divide by zero.
@@ -566,9 +566,9 @@ Partial Friend Class TextLayoutForm
 			' index PointCount.
 			PointCount = Int(_arcSweep / 11.25 + 0.5)
 			If PointCount < 5 Then PointCount = 5
-			For _dxfVertexIndex = 0 To PointCount
-				PointsX(_dxfVertexIndex) = _arcCenterX + ARCRX * Math.Cos((_arcStartAngle + _arcSweep / PointCount * _dxfVertexIndex) * Math.PI / 180.0!)
-				PointsY(_dxfVertexIndex) = ARCY - ARCRY * Math.Sin((_arcStartAngle + _arcSweep / PointCount * _dxfVertexIndex) * Math.PI / 180.0!)
+			For X = 0 To PointCount
+				PointsX(X) = _arcCenterX + ARCRX * Math.Cos((_arcStartAngle + _arcSweep / PointCount * X) * Math.PI / 180.0!)
+				PointsY(X) = ARCY - ARCRY * Math.Sin((_arcStartAngle + _arcSweep / PointCount * X) * Math.PI / 180.0!)
 			Next 
 			If _arcSweep > 359 Then
 				GOSUBCIROUT()
@@ -587,9 +587,9 @@ Partial Friend Class TextLayoutForm
 				If BeginArrowStyle <> 0 Or YASTYE <> 0 Then
 					PointCount = Int(_arcSweep / 11.25 + 0.5)
 					If PointCount < 5 Then PointCount = 5
-					For _dxfVertexIndex = 0 To PointCount
-						PointsX(_dxfVertexIndex) = _arcCenterX + ARCR * Math.Cos((_arcStartAngle + _arcSweep / PointCount * _dxfVertexIndex) * Math.PI / 180.0!)
-						PointsY(_dxfVertexIndex) = ARCY - ARCR * Math.Sin((_arcStartAngle + _arcSweep / PointCount * _dxfVertexIndex) * Math.PI / 180.0!)
+					For X = 0 To PointCount
+						PointsX(X) = _arcCenterX + ARCR * Math.Cos((_arcStartAngle + _arcSweep / PointCount * X) * Math.PI / 180.0!)
+						PointsY(X) = ARCY - ARCR * Math.Sin((_arcStartAngle + _arcSweep / PointCount * X) * Math.PI / 180.0!)
 					Next 
 					If OBJ <> "PubChord" Then
 						PointCount = PointCount + 1
@@ -605,9 +605,9 @@ Partial Friend Class TextLayoutForm
 		Else
 			PointCount = Int(_arcSweep / 11.25 + 0.5)
 			If PointCount < 5 Then PointCount = 5
-			For _dxfVertexIndex = 0 To PointCount
-				PointsX(_dxfVertexIndex) = _arcCenterX + ARCRX * Math.Cos((_arcStartAngle + _arcSweep / PointCount * _dxfVertexIndex) * Math.PI / 180.0!)
-				PointsY(_dxfVertexIndex) = ARCY - ARCRY * Math.Sin((_arcStartAngle + _arcSweep / PointCount * _dxfVertexIndex) * Math.PI / 180.0!)
+			For X = 0 To PointCount
+				PointsX(X) = _arcCenterX + ARCRX * Math.Cos((_arcStartAngle + _arcSweep / PointCount * X) * Math.PI / 180.0!)
+				PointsY(X) = ARCY - ARCRY * Math.Sin((_arcStartAngle + _arcSweep / PointCount * X) * Math.PI / 180.0!)
 			Next 
 			' The centre and the first point follow the last sample, at PointCount + 1 and
 			' PointCount + 2, without changing PointCount.

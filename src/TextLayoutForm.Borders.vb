@@ -20,28 +20,28 @@ Partial Friend Class TextLayoutForm
             SW1 = 0
             ' Column XMAX+1 always gives StateIndex 0, which flushes any run still open at the end
             ' of the row.
-            For _dxfVertexIndex = 1 To XMAX + 1
-                If PX(1, _dxfVertexIndex) = PX(1, _dxfVertexIndex - 1) And _dxfVertexIndex <= XMAX Then GoTo Next_X1
-                CX1 = _dxfVertexIndex : CY1 = Y
-                If KETU(_dxfVertexIndex, Y) > "" Then
+            For X = 1 To XMAX + 1
+                If PX(1, X) = PX(1, X - 1) And X <= XMAX Then GoTo Next_X1
+                CX1 = X : CY1 = Y
+                If KETU(X, Y) > "" Then
                     ' A cell whose range text matches the cell above lies in the same merged
                     ' range, so no edge is drawn between them.
-                    If KETU(_dxfVertexIndex, Y - 1) = KETU(_dxfVertexIndex, Y) Then
+                    If KETU(X, Y - 1) = KETU(X, Y) Then
                         StateIndex = 0
                         GoTo Touroku1
                     End If
                     ' Moves CX1,CY1 to the merged range's top-left cell, whose border is then
                     ' read.
-                    CurrentLine = KETU(_dxfVertexIndex, Y) : ParseRangeAddress()
+                    CurrentLine = KETU(X, Y) : ParseRangeAddress()
                 End If
                 ZOKU = CE(0, CX1, CY1) + 32768
-                If ZOKU = 0 Or ZOKU = 32768 Or _dxfVertexIndex > XMAX Then StateIndex = 0 Else GOSUBLINECE() : StateIndex = 1
+                If ZOKU = 0 Or ZOKU = 32768 Or X > XMAX Then StateIndex = 0 Else GOSUBLINECE() : StateIndex = 1
 Touroku1:
                 ' SW1 is 1 while a run is open. StateIndex is 1 when this edge has a border.
                 If SW1 = 0 And StateIndex = 0 Then GoTo Next_X1
                 ' A new run starts at the left end of this edge.
                 If StateIndex > SW1 Then
-                    StartX2 = PX(1, _dxfVertexIndex - 1) : StartY2 = PY(1, Y - 1)
+                    StartX2 = PX(1, X - 1) : StartY2 = PY(1, Y - 1)
                 Else
                     If SW1 > StateIndex Then
                     Else
@@ -51,7 +51,7 @@ Touroku1:
                         If LAYX(WEI1 + 4) = LAYX(Weight + 4) Then GoTo Next_X1
                     End If
 Touroku0:
-                    EndX = PX(1, _dxfVertexIndex - 1) : EndY = PY(1, Y - 1)
+                    EndX = PX(1, X - 1) : EndY = PY(1, Y - 1)
                     ' The swaps make the line use the run's saved style. The saved slots then hold
                     ' this cell's style for a run starting here.
                     CharAdvance = LineWriteMode : LineWriteMode = SXLSQ1 : SXLSQ1 = CharAdvance
@@ -62,7 +62,7 @@ Touroku0:
                     DxWeight = Int(LineWeightStrings(LineWeightIndex) * 100 + 0.5)
                     GOSUBLINEOUTKEI()
                     ' CELMIGI and CELSITA keep the furthest column and row that received any line.
-                    If _dxfVertexIndex > CELMIGI Then CELMIGI = _dxfVertexIndex
+                    If X > CELMIGI Then CELMIGI = X
                     If Y > CELSITA Then CELSITA = Y
                     StartX2 = EndX : StartY2 = EndY : SW1 = StateIndex
                     GoTo Next_X1
@@ -71,32 +71,32 @@ Touroku0:
                 ' style.
                 SW1 = 1 : SXLSQ1 = LineWriteMode : WEI1 = Weight : SXLCQ1 = ColourCount
 Next_X1:
-            Next _dxfVertexIndex
+            Next X
 Next_Y:
         Next Y
         ' Same run logic for vertical edges, which lie at PX(col-1) and are walked down each
         ' column.
-        For _dxfVertexIndex = 1 To XMAX + 1
-            If PX(1, _dxfVertexIndex) = PX(1, _dxfVertexIndex - 1) And _dxfVertexIndex <= XMAX Then GoTo Next_X
+        For X = 1 To XMAX + 1
+            If PX(1, X) = PX(1, X - 1) And X <= XMAX Then GoTo Next_X
             SW1 = 0
             For Y = 1 To YMAX + 1
                 If PY(1, Y) = PY(1, Y - 1) And Y <= YMAX Then GoTo Next_Y2
-                CX1 = _dxfVertexIndex : CY1 = Y
-                If KETU(_dxfVertexIndex, Y) > "" Then
+                CX1 = X : CY1 = Y
+                If KETU(X, Y) > "" Then
                     ' Here the merged-range test compares with the left neighbour, since vertical
                     ' edges separate columns.
-                    If KETU(_dxfVertexIndex - 1, Y) = KETU(_dxfVertexIndex, Y) Then
+                    If KETU(X - 1, Y) = KETU(X, Y) Then
                         StateIndex = 0
                         GoTo Next_Y1
                     End If
-                    CurrentLine = KETU(_dxfVertexIndex, Y) : ParseRangeAddress()
+                    CurrentLine = KETU(X, Y) : ParseRangeAddress()
                 End If
                 ZOKU = CE(1, CX1, CY1) + 32768
                 If ZOKU = 0 Or ZOKU = 32768 Or Y > YMAX Then StateIndex = 0 Else GOSUBLINECE() : StateIndex = 1
 Next_Y1:
                 If SW1 = 0 And StateIndex = 0 Then GoTo Next_Y2
                 If StateIndex > SW1 Then
-                    StartX2 = PX(1, _dxfVertexIndex - 1) : StartY2 = PY(1, Y - 1)
+                    StartX2 = PX(1, X - 1) : StartY2 = PY(1, Y - 1)
                 Else
                     If SW1 > StateIndex Then
                     Else
@@ -104,14 +104,14 @@ Next_Y1:
                         If LAYX(WEI1 + 4) = LAYX(Weight + 4) Then GoTo Next_Y2
                     End If
 touroku:
-                    EndX = PX(1, _dxfVertexIndex - 1) : EndY = PY(1, Y - 1)
+                    EndX = PX(1, X - 1) : EndY = PY(1, Y - 1)
                     CharAdvance = LineWriteMode : LineWriteMode = SXLSQ1 : SXLSQ1 = CharAdvance
                     CharAdvance = Weight : Weight = WEI1 : WEI1 = CharAdvance
                     CharAdvance = ColourCount : ColourCount = SXLCQ1 : SXLCQ1 = CharAdvance
                     OUTLY = Weight + 4 : LineWeightIndex = LineWeightCodes(Weight)
                     DxWeight = Int(LineWeightStrings(LineWeightIndex) * 100 + 0.5)
                     GOSUBLINEOUTKEI()
-                    If _dxfVertexIndex > CELMIGI Then CELMIGI = _dxfVertexIndex
+                    If X > CELMIGI Then CELMIGI = X
                     If Y > CELSITA Then CELSITA = Y
                     StartX2 = EndX : StartY2 = EndY : SW1 = StateIndex
                     GoTo Next_Y2
@@ -120,18 +120,18 @@ touroku:
 Next_Y2:
             Next Y
 Next_X:
-        Next _dxfVertexIndex
+        Next X
         ' Diagonals are never merged. Each cell or merged range draws its own.
         For Y = 1 To YMAX
             SW1 = 0
-            For _dxfVertexIndex = 1 To XMAX
-                CX1 = _dxfVertexIndex : CY1 = Y
-                CX2 = _dxfVertexIndex : CY2 = Y
-                If KETU(_dxfVertexIndex, Y) > "" Then
+            For X = 1 To XMAX
+                CX1 = X : CY1 = Y
+                CX2 = X : CY2 = Y
+                If KETU(X, Y) > "" Then
                     ' Only the top-left cell of a merged range draws its diagonals, and they span
                     ' the whole range through CX2,CY2.
-                    If KETU(_dxfVertexIndex - 1, Y) = KETU(_dxfVertexIndex, Y) Or KETU(_dxfVertexIndex, Y - 1) = KETU(_dxfVertexIndex, Y) Then GoTo Next_X2
-                    CurrentLine = KETU(_dxfVertexIndex, Y) : ParseRangeAddress()
+                    If KETU(X - 1, Y) = KETU(X, Y) Or KETU(X, Y - 1) = KETU(X, Y) Then GoTo Next_X2
+                    CurrentLine = KETU(X, Y) : ParseRangeAddress()
                 End If
                 ZOKU = CE(2, CX1, CY1) + 32768
                 If ZOKU = 0 Or ZOKU = 32768 Then
@@ -139,7 +139,7 @@ Next_X:
                 Else
                     ' Runs from the bottom-left corner to the top-right corner.
                     StartX2 = PX(1, CX1 - 1) : EndY = PY(1, CY1 - 1) : EndX = PX(1, CX2) : StartY2 = PY(1, CY2) : GOSUBLINECE() : GOSUBLINEOUTKEI()
-                    If _dxfVertexIndex > CELMIGI Then CELMIGI = _dxfVertexIndex
+                    If X > CELMIGI Then CELMIGI = X
                     If Y > CELSITA Then CELSITA = Y
                 End If
                 ZOKU = CE(3, CX1, CY1) + 32768
@@ -148,11 +148,11 @@ Next_X:
                 Else
                     ' Runs from the top-left corner to the bottom-right corner.
                     StartX2 = PX(1, CX1 - 1) : StartY2 = PY(1, CY1 - 1) : EndX = PX(1, CX2) : EndY = PY(1, CY2) : GOSUBLINECE() : GOSUBLINEOUTKEI()
-                    If _dxfVertexIndex > CELMIGI Then CELMIGI = _dxfVertexIndex
+                    If X > CELMIGI Then CELMIGI = X
                     If Y > CELSITA Then CELSITA = Y
                 End If
 Next_X2:
-            Next _dxfVertexIndex
+            Next X
         Next Y
     End Sub
 
@@ -247,14 +247,14 @@ Routine:
     End Sub
 
     Private Sub BuildColumnLetter()
-        CX = _dxfVertexIndex : If CX > XMAX Then CX = XMAX
+        CX = X : If CX > XMAX Then CX = XMAX
         ' Gives at most two letters. For example, CX=28 gives 27\26=1 for "A" and 27 Mod 26=1 for
         ' "B", making "AB".
         If CX < 27 Then XCEL = Chr(CX + 64) Else XCEL = Chr((CX - 1) \ 26 + 64) & Chr((CX - 1) Mod 26 + 65)
     End Sub
 
     Private Sub GOSUBCELLNC()
-        CX = _dxfVertexIndex
+        CX = X
         If CX > XMAX Then
             ' Columns past XMAX are capped at 256 or 676 depending on _excelVersion, not at XMAX.
             If _excelVersion <= 11 And CX > 256 Then CX = 256

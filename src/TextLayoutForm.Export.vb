@@ -401,14 +401,14 @@ WriteFeature:
 			WriteGroupInteger(GroupCode, ScratchShort)
 			' Closed shapes stop one point early: the last point repeats the first, and group 70 =
 			' 1 closes the loop. A closed 32-segment circle writes 32 vertices.
-			For _dxfVertexIndex = 0 To PointCount - _closedFlag
+			For X = 0 To PointCount - _closedFlag
 				_entityType = "VERTEX"
 				WriteDxfEntityHeader()
 				GroupCode = 10
-				DrawX = PointsX(_dxfVertexIndex)
+				DrawX = PointsX(X)
 				WriteDxfX()
 				GroupCode = 20
-				DrawY = PointsY(_dxfVertexIndex)
+				DrawY = PointsY(X)
 				WriteDxfY()
 			Next
 			GroupCode = 0
@@ -427,12 +427,12 @@ WriteFeature:
 			GroupCode = 43
 			Angle = 0
 			WriteGroupReal(GroupCode, Angle)
-			For _dxfVertexIndex = 0 To PointCount - _closedFlag
+			For X = 0 To PointCount - _closedFlag
 				GroupCode = 10
-				DrawX = PointsX(_dxfVertexIndex)
+				DrawX = PointsX(X)
 				WriteDxfX()
 				GroupCode = 20
-				DrawY = PointsY(_dxfVertexIndex)
+				DrawY = PointsY(X)
 				WriteDxfY()
 			Next
 		End If

@@ -19,12 +19,12 @@ Partial Friend Class TextLayoutForm
         ReDim KETU(XMAX + 1, YMAX + 1)
         '列の右端（ポイント→mm、XL納り誤差 SEIDOK に丸める）
         CELX = 0
-        For _dxfVertexIndex = 1 To XMAX
+        For X = 1 To XMAX
             GOSUBROWS()
             CELW = xlSheet.Range(RANG).Width
             CELX = CELX + CELW * 25.4 / 72
-            PX(1, _dxfVertexIndex) = CELX
-            If SEIDOK > 0 Then PX(1, _dxfVertexIndex) = Int(CELX / SEIDOK + 0.5) * SEIDOK
+            PX(1, X) = CELX
+            If SEIDOK > 0 Then PX(1, X) = Int(CELX / SEIDOK + 0.5) * SEIDOK
         Next
         PX(1, XMAX + 1) = PX(1, XMAX)
         '行の下端
@@ -41,17 +41,17 @@ Partial Friend Class TextLayoutForm
         For Y = 1 To YMAX + 1
             JobCount = JobCount + 1 : GOSUBPIC()
             If CANCELMEMO = 1 Then Exit Sub
-            For _dxfVertexIndex = 1 To XMAX + 1
+            For X = 1 To XMAX + 1
                 GOSUBCELL()
-                If Y <= YMAX And _dxfVertexIndex <= XMAX Then
-                    STY1 = XLEDGETOP : GOSUBKEIGET() : CE(0, _dxfVertexIndex, Y) = ZOKU - 32768
-                    STY1 = XLEDGELEFT : GOSUBKEIGET() : CE(1, _dxfVertexIndex, Y) = ZOKU - 32768
-                    STY1 = XLDIAGONALUP : GOSUBKEIGET() : CE(2, _dxfVertexIndex, Y) = ZOKU - 32768
-                    STY1 = XLDIAGONALDOWN : GOSUBKEIGET() : CE(3, _dxfVertexIndex, Y) = ZOKU - 32768
-                    If xlSheet.Range(RANG).MergeCells Then KETU(_dxfVertexIndex, Y) = xlSheet.Range(RANG).MergeArea.Address
+                If Y <= YMAX And X <= XMAX Then
+                    STY1 = XLEDGETOP : GOSUBKEIGET() : CE(0, X, Y) = ZOKU - 32768
+                    STY1 = XLEDGELEFT : GOSUBKEIGET() : CE(1, X, Y) = ZOKU - 32768
+                    STY1 = XLDIAGONALUP : GOSUBKEIGET() : CE(2, X, Y) = ZOKU - 32768
+                    STY1 = XLDIAGONALDOWN : GOSUBKEIGET() : CE(3, X, Y) = ZOKU - 32768
+                    If xlSheet.Range(RANG).MergeCells Then KETU(X, Y) = xlSheet.Range(RANG).MergeArea.Address
                 Else
-                    If Y > YMAX Then STY1 = XLEDGEBOTTOM : GOSUBKEIGET() : CE(0, _dxfVertexIndex, Y) = ZOKU - 32768
-                    If _dxfVertexIndex > XMAX Then STY1 = XLEDGERIGHT : GOSUBKEIGET() : CE(1, _dxfVertexIndex, Y) = ZOKU - 32768
+                    If Y > YMAX Then STY1 = XLEDGEBOTTOM : GOSUBKEIGET() : CE(0, X, Y) = ZOKU - 32768
+                    If X > XMAX Then STY1 = XLEDGERIGHT : GOSUBKEIGET() : CE(1, X, Y) = ZOKU - 32768
                 End If
             Next
         Next
@@ -59,13 +59,13 @@ Partial Friend Class TextLayoutForm
         For Y = 1 To YMAX
             JobCount = JobCount + 1 : GOSUBPIC()
             If CANCELMEMO = 1 Then Exit Sub
-            For _dxfVertexIndex = 1 To XMAX
-                CX2 = _dxfVertexIndex : CY2 = Y
-                If KETU(_dxfVertexIndex, Y) > "" Then
-                    CurrentLine = KETU(_dxfVertexIndex, Y) : ParseRangeAddress()
-                    If CX1 <> _dxfVertexIndex Or CY1 <> Y Then GoTo NEXT_CELL
+            For X = 1 To XMAX
+                CX2 = X : CY2 = Y
+                If KETU(X, Y) > "" Then
+                    CurrentLine = KETU(X, Y) : ParseRangeAddress()
+                    If CX1 <> X Or CY1 <> Y Then GoTo NEXT_CELL
                 End If
-                XBA = PX(1, _dxfVertexIndex - 1) : YBA = PY(1, Y - 1)
+                XBA = PX(1, X - 1) : YBA = PY(1, Y - 1)
                 XEA = PX(1, CX2) : YEA = PY(1, CY2)
                 GOSUBCELL()
                 TEXA = xlSheet.Range(RANG).Text

@@ -283,7 +283,7 @@ Partial Class TextLayoutForm
     Private FlipVertical As Short
     Private FlipHorizontal As Short
     Private _entityType As String
-    Private _dxfVertexIndex As Short
+    Private X As Short
     Private _closedFlag As Short
     Private PointCount As Short
     Private Y As Short
