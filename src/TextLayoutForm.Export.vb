@@ -35,7 +35,7 @@ Partial Friend Class TextLayoutForm
 		If FREEC = 0 Then
 			FREEC = 1
 			If DxOutlineEnabled = 1 Then EmitDxfCircle()
-			If ExportFormat = 1 Then EmitSvgCircle()
+			If ExportFormat = 1 Then EmitSxfCircle()
 		Else
 			_arcSweep = 360
 			PointCount = 32
@@ -56,7 +56,7 @@ Partial Friend Class TextLayoutForm
 		If FREEA = 0 And RENKA = 0 Then
 			FREEA = 1
 			If DxOutlineEnabled = 1 Then EmitDxfArc()
-			If ExportFormat = 1 Then EmitSvgArc()
+			If ExportFormat = 1 Then EmitSxfArc()
 		Else
 			' A step of 11.25 degrees matches the circle's 32 segments. A 90-degree sweep gives 8
 			' segments, and anything under 5 is raised to 5. PointsX/PointsY need PointCount + 1
@@ -78,7 +78,7 @@ Partial Friend Class TextLayoutForm
 		If FREEC = 0 Then
 			FREEC = 1
 			If DxOutlineEnabled = 1 Then EmitDxfEllipse()
-			If ExportFormat = 1 Then EmitSvgEllipse()
+			If ExportFormat = 1 Then EmitSxfEllipse()
 		Else
 			' Uses the PointsX/PointsY and PointCount already filled by the caller; nothing is
 			' computed here.
@@ -110,7 +110,7 @@ Partial Friend Class TextLayoutForm
 		BuildLayerSelection()
 		AppendWeightArgs()
 		FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier((OriginX + StartX2) * Scale) & "','" & FormatMultiplier((YWIDE - OriginY - StartY2) * Scale) & "','" & FormatMultiplier((OriginX + EndX) * Scale) & "','" & FormatMultiplier((YWIDE - OriginY - EndY) * Scale) & "')"
-		WriteSvgRecord()
+		WriteSxfRecord()
 	End Sub
 
 	Private Sub GOSUBSXPOLY()
@@ -135,30 +135,30 @@ WriteFeature:
 		If LineWeightIndex > 0 And LineWriteMode > 0 Then
 			GOSUBSXPOLYSUB1()
 			GOSUBSXPOLYSUB2()
-			WriteSvgRecord()
+			WriteSxfRecord()
 		End If
 	End Sub
 
-	Private Sub EmitSvgCircle()
+	Private Sub EmitSxfCircle()
 		If ARCR = 0 Then Exit Sub
 		LineBuffer = "circle_feature("
 		BuildLayerSelection()
 		AppendWeightArgs()
 		FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier((OriginX + _arcCenterX) * Scale) & "','" & FormatMultiplier((YWIDE - OriginY - ARCY) * Scale) & "','" & FormatMultiplier(ARCR * Scale) & "')"
-		WriteSvgRecord()
+		WriteSxfRecord()
 	End Sub
 
-	Private Sub EmitSvgArc()
+	Private Sub EmitSxfArc()
 		If ARCR = 0 Or _arcStartAngle = _arcEndAngle Then Exit Sub
 		LineBuffer = "arc_feature("
 		BuildLayerSelection()
 		AppendWeightArgs()
 		FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier((OriginX + _arcCenterX) * Scale) & "','" & FormatMultiplier((YWIDE - OriginY - ARCY) * Scale) & "','" & FormatMultiplier(ARCR * Scale) & "'," & FormatQuotedInteger(0) & ","
 		FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier(_arcStartAngle) & "','" & FormatMultiplier(_arcEndAngle) & "')"
-		WriteSvgRecord()
+		WriteSxfRecord()
 	End Sub
 
-	Private Sub EmitSvgEllipse()
+	Private Sub EmitSxfEllipse()
 		If ARCRX = 0 And ARCRY = 0 Then Exit Sub
 		LineBuffer = "ellipse_feature("
 		BuildLayerSelection()
@@ -178,7 +178,7 @@ WriteFeature:
 			LengthFactorA = ARCRX
 		End If
 		FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier((OriginX + _arcCenterX) * Scale) & "','" & FormatMultiplier((YWIDE - OriginY - ARCY) * Scale) & "','" & FormatMultiplier(RunLength * Scale) & "','" & FormatMultiplier(LengthFactorA * Scale) & "','" & FormatMultiplier(RotationAngle) & "')"
-		WriteSvgRecord()
+		WriteSxfRecord()
 	End Sub
 
 	Private Sub GOSUBSXELARC()
@@ -207,7 +207,7 @@ WriteFeature:
 		End If
 		FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier((OriginX + _arcCenterX) * Scale) & "','" & FormatMultiplier((YWIDE - OriginY - ARCY) * Scale) & "','" & FormatMultiplier(RunLength * Scale) & "','" & FormatMultiplier(LengthFactorA * Scale) & "'," & FormatQuotedInteger(0) & ",'" & FormatMultiplier(RotationAngle) & "','"
 		FeatureBuffer = FeatureBuffer & FormatMultiplier(_arcStartAngle) & "','" & FormatMultiplier(_arcEndAngle) & "')"
-		WriteSvgRecord()
+		WriteSxfRecord()
 	End Sub
 
 	Private Sub WriteNuriPolyline()
@@ -218,7 +218,7 @@ WriteFeature:
 		GOSUBSXPOLYSUB2()
 		' LayerSeq stays 11 after this call.
 		LayerSeq = 11
-		WriteSvgRecord()
+		WriteSxfRecord()
 	End Sub
 
 	Private Sub GOSUBSXPOLYSUB1()
@@ -255,7 +255,7 @@ WriteFeature:
 		Next
 	End Sub
 
-	Private Sub WriteSvgRecord()
+	Private Sub WriteSxfRecord()
 		' Each SXF record is three lines on file 3: feature name, layer sequence, then arguments.
 		PrintLine(3, LineBuffer)
 		PrintLine(3, LayerSeq)

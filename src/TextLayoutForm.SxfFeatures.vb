@@ -317,7 +317,7 @@ SXFHE220:
         ' TATE 0 writes '1'.
         ScratchShort = TATE + 1
         FeatureBuffer = FeatureBuffer & FormatQuotedInteger(ScratchShort) & ")"
-        Call WriteSvgRecord() '2012.7.16 MOVE
+        Call WriteSxfRecord() '2012.7.16 MOVE
         ' This stops horizontal text from falling into the vertical branch.
         Exit Sub
 SXTE110:
@@ -362,7 +362,7 @@ SXTE110:
         FeatureBuffer = FeatureBuffer & FormatQuotedInteger(ScratchShort) & ","
         ScratchShort = TATE + 1
         FeatureBuffer = FeatureBuffer & FormatQuotedInteger(ScratchShort) & ")"
-        Call WriteSvgRecord() '2012.7.16 MOVE
+        Call WriteSxfRecord() '2012.7.16 MOVE
 
 
     End Sub
