@@ -17,7 +17,7 @@ Partial Friend Class TextLayoutForm
 		_arcStartAngle = _shape.Adjustments.Item(1)
 		_arcEndAngle = _shape.Adjustments.Item(2)
 		' Only the first warning is kept.
-		If Err.Number > 0 And _overwriteWarning = "" Then _overwriteWarning = "エクセルバージョン違い円弧あり正しく描けません"
+		If Err.Number > 0 And _warningText = "" Then _warningText = "エクセルバージョン違い円弧あり正しく描けません"
 		On Error GoTo 0
 		
 		If _excelVersion >= 12 Then
@@ -638,7 +638,7 @@ Partial Friend Class TextLayoutForm
 		' The points hold 0 to 1 fractions of the shape box. Each one is mirrored, mapped to shape
 		' coordinates and written back in place; this works because the write index never passes
 		' the read index. A point equal to the last kept one is dropped.
-		CutLayerCount = - 1
+		InnerIndex = - 1
 		' For a closed outline, the last point is left out here.
 		For CurrentIndex = 0 To PointCount - _closedFlag
 			StartX2 = PointsX(CurrentIndex)
@@ -649,26 +649,26 @@ Partial Friend Class TextLayoutForm
 			If FlipHorizontal Then
 				StartX2 = 1 - StartX2
 			End If
-			If CutLayerCount = - 1 Then
+			If InnerIndex = - 1 Then
 				GoTo SUITORI
-			ElseIf PointsX(CutLayerCount) = _shapeLeft + _shapeWidth * StartX2 And PointsY(CutLayerCount) = _shapeTop + _shapeHeight * StartY2 Then 
+			ElseIf PointsX(InnerIndex) = _shapeLeft + _shapeWidth * StartX2 And PointsY(InnerIndex) = _shapeTop + _shapeHeight * StartY2 Then 
 				GoTo TSUGI
 			End If
 SUITORI: 
-			CutLayerCount = CutLayerCount + 1
-			PointsX(CutLayerCount) = _shapeLeft + _shapeWidth * StartX2
-			PointsY(CutLayerCount) = _shapeTop + _shapeHeight * StartY2
+			InnerIndex = InnerIndex + 1
+			PointsX(InnerIndex) = _shapeLeft + _shapeWidth * StartX2
+			PointsY(InnerIndex) = _shapeTop + _shapeHeight * StartY2
 TSUGI: 
 		Next 
 		
 		' For a closed outline, trailing points equal to the first are dropped, while at least one
 		' point is kept.
-		While CutLayerCount > 0 And _closedFlag = 1 And PointsX(0) = PointsX(CutLayerCount) And PointsY(0) = PointsY(CutLayerCount)
-			CutLayerCount = CutLayerCount - 1
+		While InnerIndex > 0 And _closedFlag = 1 And PointsX(0) = PointsX(InnerIndex) And PointsY(0) = PointsY(InnerIndex)
+			InnerIndex = InnerIndex - 1
 		End While
-		' For example, a closed outline with five distinct points ends with CutLayerCount 4 and
+		' For example, a closed outline with five distinct points ends with InnerIndex 4 and
 		' PointCount 5.
-		PointCount = CutLayerCount + _closedFlag
+		PointCount = InnerIndex + _closedFlag
 		
 		If _rotation <> 0 Then
 			GOSUBPOLRO()

@@ -6,7 +6,7 @@ Partial Friend Class TextLayoutForm
     '-----------------------------------DXWEI------
     'ACADの線太さの単位はｍｍの1/100  CADMIの単位は１ｍｍの1/4000
 
-    Private Sub ApplyTextStyleFlags() '属性決定
+    Private Sub ApplyShapeLineFlags() '属性決定
         ' Any StyleType not listed keeps mode 1.
         LineWriteMode = 1
         If StyleType = 1 Then
@@ -259,8 +259,8 @@ Partial Friend Class TextLayoutForm
         GOSUBBWCHENGI()
         ' YTEIGICOLN is at most 255 here, so YTEIG3 and DxfColorCodes must hold index 256.
         YTEIGICOLN = YTEIGICOLN + 1
-        For CutLayerCount = 0 To 3
-            YTEIG3(CutLayerCount, YTEIGICOLN) = RGB3(CutLayerCount)
+        For InnerIndex = 0 To 3
+            YTEIG3(InnerIndex, YTEIGICOLN) = RGB3(InnerIndex)
         Next
         ColourCount = YTEIGICOLN
         ' The new index takes the DXF code of KARICOL, the nearest of the first 16.

@@ -208,9 +208,9 @@ Routine:
         If PointCount > 1 Then
             For CurrentIndex = 0 To PointCount - 1
                 If PointsX(CurrentIndex) = PointsX(CurrentIndex + 1) And PointsY(CurrentIndex) = PointsY(CurrentIndex + 1) Then
-                    For CutLayerCount = CurrentIndex + 1 To PointCount - 1
-                        PointsX(CutLayerCount) = PointsX(CutLayerCount + 1) : PointsY(CutLayerCount) = PointsY(CutLayerCount + 1)
-                    Next CutLayerCount
+                    For InnerIndex = CurrentIndex + 1 To PointCount - 1
+                        PointsX(InnerIndex) = PointsX(InnerIndex + 1) : PointsY(InnerIndex) = PointsY(InnerIndex + 1)
+                    Next InnerIndex
                     PointCount = PointCount - 1 : GoTo Routine
                 End If
             Next CurrentIndex

@@ -355,19 +355,19 @@ LABEL011:
 
         Scale = Val(StrConv(Text2.Text, vbNarrow))
 
-        _overwriteWarning = ""
+        _warningText = ""
 
         ' Dir returns the bare file name when the file exists and "" when it does not.
         ProgressMarks = Dir(RDIR & SxfTempPath)
 
         If ProgressMarks > "" Then
-            _overwriteWarning = _overwriteWarning & ProgressMarks & Chr(13) & Chr(10)
+            _warningText = _warningText & ProgressMarks & Chr(13) & Chr(10)
         End If
 
         ProgressMarks = Dir(RDIR & DxfTempPath)
 
         If ProgressMarks > "" Then
-            _overwriteWarning = _overwriteWarning & ProgressMarks & Chr(13) & Chr(10)
+            _warningText = _warningText & ProgressMarks & Chr(13) & Chr(10)
         End If
 
         For _listIndex = 0 To List1.Items.Count - 1
@@ -390,19 +390,19 @@ LABEL011:
 
                     If ProgressMarks > "" Then
 
-                        _overwriteWarning = _overwriteWarning & ProgressMarks & Chr(13) & Chr(10)
+                        _warningText = _warningText & ProgressMarks & Chr(13) & Chr(10)
                     End If
                 End If
             Next
         Next
 
 
-        If _overwriteWarning = "" Then
+        If _warningText = "" Then
         Else
-            _overwriteWarning = _overwriteWarning & "が上書きされます!!"
+            _warningText = _warningText & "が上書きされます!!"
             ' OK returns 1; any other answer skips the conversion and ends the program.
-            KEISW = MsgBox(_overwriteWarning, MsgBoxStyle.Critical + MsgBoxStyle.OkCancel + MsgBoxStyle.Question)
-            _overwriteWarning = ""
+            KEISW = MsgBox(_warningText, MsgBoxStyle.Critical + MsgBoxStyle.OkCancel + MsgBoxStyle.Question)
+            _warningText = ""
 
             If KEISW <> 1 Then
 
@@ -473,7 +473,7 @@ LABEL018:
         ' Reset so that a stale value cannot pass as Yes when no sheet was converted.
         _listIndex = 0
         If _progressCounter > 0 Then
-            _listIndex = MsgBox(_overwriteWarning & Chr(13) & Chr(10) & "変換が完了しました" & Chr(13) & Chr(10) & "プログラムを終了しますか？", MsgBoxStyle.Question + MsgBoxStyle.YesNo)
+            _listIndex = MsgBox(_warningText & Chr(13) & Chr(10) & "変換が完了しました" & Chr(13) & Chr(10) & "プログラムを終了しますか？", MsgBoxStyle.Question + MsgBoxStyle.YesNo)
         End If
 
 

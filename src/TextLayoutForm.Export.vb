@@ -123,9 +123,9 @@ ScanPoints:
 		For CurrentIndex = 0 To PointCount - 1
 			' Removes the later of two equal neighbouring points and rescans from the start.
 			If PointsX(CurrentIndex) = PointsX(CurrentIndex + 1) And PointsY(CurrentIndex) = PointsY(CurrentIndex + 1) Then
-				For CutLayerCount = CurrentIndex + 1 To PointCount - 1
-					PointsX(CutLayerCount) = PointsX(CutLayerCount + 1)
-					PointsY(CutLayerCount) = PointsY(CutLayerCount + 1)
+				For InnerIndex = CurrentIndex + 1 To PointCount - 1
+					PointsX(InnerIndex) = PointsX(InnerIndex + 1)
+					PointsY(InnerIndex) = PointsY(InnerIndex + 1)
 				Next
 				PointCount = PointCount - 1
 				GoTo ScanPoints

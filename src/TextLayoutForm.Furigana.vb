@@ -6,18 +6,18 @@ Partial Friend Class TextLayoutForm
         FURIS(11) = ""
         CurrentLine = Mid(TEXA, 1, 1)
         ' The starting parity puts kana runs in even slots and kanji runs in odd slots.
-        If InStr(FURISOU, CurrentLine) > 0 Then CutLayerCount = 0 Else CutLayerCount = 1
+        If InStr(FURISOU, CurrentLine) > 0 Then InnerIndex = 0 Else InnerIndex = 1
         For CurrentIndex = 1 To Len(TEXA)
             CurrentLine = Mid(TEXA, CurrentIndex, 1)
             If Asc("亜") <= Asc(CurrentLine) And Asc(CurrentLine) <= Asc("熙") Then
-                If CutLayerCount Mod 2 = 0 Then CutLayerCount = CutLayerCount + 1 : FURIS(CutLayerCount + 10) = ""
+                If InnerIndex Mod 2 = 0 Then InnerIndex = InnerIndex + 1 : FURIS(InnerIndex + 10) = ""
             Else
-                If CutLayerCount Mod 2 = 1 Then CutLayerCount = CutLayerCount + 1 : FURIS(CutLayerCount + 10) = ""
+                If InnerIndex Mod 2 = 1 Then InnerIndex = InnerIndex + 1 : FURIS(InnerIndex + 10) = ""
             End If
-            FURIS(CutLayerCount + 10) = FURIS(CutLayerCount + 10) & CurrentLine
+            FURIS(InnerIndex + 10) = FURIS(InnerIndex + 10) & CurrentLine
         Next CurrentIndex
         _searchPosition = Len(FURIS(9)) + 1 : FURINO(0, 10) = 0 : FURINO(1, 10) = 0
-        For CurrentIndex = 0 To (Int(CutLayerCount / 2) * 2) Step 2
+        For CurrentIndex = 0 To (Int(InnerIndex / 2) * 2) Step 2
             CurrentLine = StrConv(StrConv(FURIS(CurrentIndex + 10), vbWide), FURITYPE)
             ' Skipping past the preceding kanji run's length guarantees each kanji gets at least
             ' one reading character.
@@ -33,12 +33,12 @@ Partial Friend Class TextLayoutForm
 1000:   Next CurrentIndex
         ' Kanji runs take the reading between neighbouring kana matches, and the last run takes
         ' the rest; for 食べ物 read たべもの, 食 gets 1-1 (た) and 物 gets 3-4 (もの).
-        For CurrentIndex = 1 To Int(CutLayerCount / 2 + 0.5) * 2 - 1 Step 2
+        For CurrentIndex = 1 To Int(InnerIndex / 2 + 0.5) * 2 - 1 Step 2
             If CurrentIndex = 0 Then FURINO(0, CurrentIndex + 10) = 1 Else FURINO(0, CurrentIndex + 10) = FURINO(1, CurrentIndex - 1 + 10) + 1
-            If CurrentIndex = CutLayerCount Then FURINO(1, CurrentIndex + 10) = Len(FURISOU) Else FURINO(1, CurrentIndex + 10) = FURINO(0, CurrentIndex + 1 + 10) - 1
+            If CurrentIndex = InnerIndex Then FURINO(1, CurrentIndex + 10) = Len(FURISOU) Else FURINO(1, CurrentIndex + 10) = FURINO(0, CurrentIndex + 1 + 10) - 1
         Next CurrentIndex
 10:     FURINN = 0 : _matchPosition = 0
-        For CurrentIndex = 0 To CutLayerCount
+        For CurrentIndex = 0 To InnerIndex
             _matchPosition = _matchPosition + Len(FURIS(CurrentIndex + 10))
             If CurrentIndex Mod 2 = 0 Then GoTo 2500
             If FURIS(CurrentIndex + 10) = "" Then GoTo 2500

@@ -341,9 +341,9 @@ L3:
 	Private Sub GOSUBSUBETE()
 		For CurrentIndex = 1 To PRFONTN
 			_lookupKey = PRFONT(1, CurrentIndex)
-			For CutLayerCount = 1 To PRFONTN
-				If _lookupKey = PRFONT(0, CutLayerCount) Then GoTo L9
-			Next CutLayerCount
+			For InnerIndex = 1 To PRFONTN
+				If _lookupKey = PRFONT(0, InnerIndex) Then GoTo L9
+			Next InnerIndex
 			PRFONTN = PRFONTN + 1
 			PRFONT(0, PRFONTN) = _lookupKey '40 8
 			PRFONT(1, PRFONTN) = _lookupKey '40 8

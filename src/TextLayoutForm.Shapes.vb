@@ -274,9 +274,9 @@ Nono:
         End If
     End Sub
     Private Sub DrawTextBox()
-        ' Nothing is drawn when Balance is 0.
-        If Balance = 0 Then Exit Sub
-        If Balance = 0 Then StyleType = 0 : Weight = 0 : LineWeightIndex = 0
+        ' Nothing is drawn when LineVisible is 0.
+        If LineVisible = 0 Then Exit Sub
+        If LineVisible = 0 Then StyleType = 0 : Weight = 0 : LineWeightIndex = 0
         _closedFlag = 1 : PointCount = 4
         PointsX(0) = 0 : PointsY(0) = 1
         PointsX(1) = CharAdvance : PointsY(1) = 0

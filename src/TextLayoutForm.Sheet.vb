@@ -199,12 +199,12 @@ Partial Friend Class TextLayoutForm
 		' one reuses that earlier number. For example, names A, B, A give LAYX 1, 2, 1 and
 		' LayerCount 2.
 		Do Until CurrentIndex > 18 '012A. ONSTRAT' ONLAY1044,105
-			For CutLayerCount = 1 To CurrentIndex - 1
-				If LayerNames(CurrentIndex) = LayerNames(CutLayerCount) Then
-					LAYX(CurrentIndex) = CutLayerCount
+			For InnerIndex = 1 To CurrentIndex - 1
+				If LayerNames(CurrentIndex) = LayerNames(InnerIndex) Then
+					LAYX(CurrentIndex) = InnerIndex
 					GoTo 1232000 'ノーセット
 				End If
-			Next CutLayerCount
+			Next InnerIndex
 			' LayerCount must be zero before this loop, which the export routine sets at its
 			' start; otherwise the layer numbers keep rising across runs.
 			LayerCount = LayerCount + 1

@@ -130,11 +130,11 @@ NEXT_CELL:
                 StyleType = _shape.Line.DashStyle
                 Weight = _shape.Line.Weight * 4
                 _colorValue = _shape.Line.ForeColor.RGB
-                ApplyTextStyleFlags()
-                Balance = 1
+                ApplyShapeLineFlags()
+                LineVisible = 1
             Else
                 LineWeightIndex = 0
-                Balance = 0
+                LineVisible = 0
             End If
             '塗り
             If _shape.Fill.Visible Then

@@ -10,11 +10,11 @@ Partial Friend Class TextLayoutForm
 
         ' Kept layers are renumbered 1..n with no gaps. Example: with TEIGICUT set and only layers
         ' 2 and 5 used, LAYCUT(2)=1 and LAYCUT(5)=2. With TEIGICUT = 0, LAYCUT(i) = i.
-        CutLayerCount = 0
+        InnerIndex = 0
         For CurrentIndex = 1 To LayerCount
             If TEIGICUT = 0 Or ComponentUsage(0, CurrentIndex) > 0 Then
-                CutLayerCount = CutLayerCount + 1
-                LAYCUT(CurrentIndex) = CutLayerCount
+                InnerIndex = InnerIndex + 1
+                LAYCUT(CurrentIndex) = InnerIndex
             End If
         Next CurrentIndex
 

@@ -323,25 +323,25 @@ Partial Friend Class TextLayoutForm
                             Dim AR As String = ""
                             Dim L7, L8 As Short
                             LengthFactorA = 0
-                            For CutLayerCount = KYUSEIKAIGYOU + 1 To TGYON
-                                AR = AR & TBUN(CutLayerCount) '行の文字を連結
-                            Next CutLayerCount
-                            For CutLayerCount = 1 To Len(AR) '文字列を分解
-                                CharCode = Asc(Mid(AR, CutLayerCount, 1))
+                            For InnerIndex = KYUSEIKAIGYOU + 1 To TGYON
+                                AR = AR & TBUN(InnerIndex) '行の文字を連結
+                            Next InnerIndex
+                            For InnerIndex = 1 To Len(AR) '文字列を分解
+                                CharCode = Asc(Mid(AR, InnerIndex, 1))
                                 If TATE = 0 And 0 < CharCode And CharCode < 256 Then
                                     CharFactorA = 0.5
                                 Else
                                     CharFactorA = 1
                                 End If
                                 LengthFactorA = LengthFactorA + CharFactorA
-                            Next CutLayerCount
+                            Next InnerIndex
                             ' Target width per line in units, rounded up by negating before Int.
                             ' Example: 7 units over 2 lines gives 4.
                             L7 = Int(-LengthFactorA / (TGYON - KYUSEIKAIGYOU)) * -1 '文字列を行数で割る
                             L8 = 1 '開始点
                             LengthFactorA = 0
-                            For CutLayerCount = 1 To Len(AR) '文字列を分解
-                                CharCode = Asc(Mid(AR, CutLayerCount, 1))
+                            For InnerIndex = 1 To Len(AR) '文字列を分解
+                                CharCode = Asc(Mid(AR, InnerIndex, 1))
                                 If TATE = 0 And 0 < CharCode And CharCode < 256 Then
                                     CharFactorA = 0.5
                                 Else
@@ -352,8 +352,8 @@ Partial Friend Class TextLayoutForm
                                 If LengthFactorA > L7 Then
                                     '次行へ移る場合
                                     KYUSEIKAIGYOU = KYUSEIKAIGYOU + 1
-                                    TBUN(KYUSEIKAIGYOU) = Mid(AR, L8, CutLayerCount - L8)
-                                    L8 = CutLayerCount
+                                    TBUN(KYUSEIKAIGYOU) = Mid(AR, L8, InnerIndex - L8)
+                                    L8 = InnerIndex
                                     LengthFactorA = CharFactorA
                                     '最後の行に達した時
                                     If KYUSEIKAIGYOU + 1 = TGYON Then
@@ -362,7 +362,7 @@ Partial Friend Class TextLayoutForm
                                         Exit For
                                     End If
                                 End If
-                            Next CutLayerCount
+                            Next InnerIndex
                         End If
                     End If
                 End If
@@ -423,23 +423,23 @@ Partial Friend Class TextLayoutForm
     ''' </summary>
     Private Sub GOSUBKANACHECK() '次行とのかな合わせ処理
 1:
-        CutLayerCount = 0
+        InnerIndex = 0
         For TextGroupCount = 1 To TGYON - 1
-            CutLayerCount = CutLayerCount + Len(TBUN(TextGroupCount))   '代入文字数
+            InnerIndex = InnerIndex + Len(TBUN(TextGroupCount))   '代入文字数
             For CurrentIndex = 1 To FURINN 'かな指定のチェック
-                If (FURINO(0, CurrentIndex) <= CutLayerCount And CutLayerCount < FURINO(1, CurrentIndex)) Then 'かな指定範囲内の時
+                If (FURINO(0, CurrentIndex) <= InnerIndex And InnerIndex < FURINO(1, CurrentIndex)) Then 'かな指定範囲内の時
                     For _searchPosition = FURINN To CurrentIndex Step -1 'かな指定を一つづつ移し
                         FURIS(_searchPosition + 1) = FURIS(_searchPosition)
                         FURINO(0, _searchPosition + 1) = FURINO(0, _searchPosition)
                         FURINO(1, _searchPosition + 1) = FURINO(1, _searchPosition)
                     Next _searchPosition
                     FURINN = FURINN + 1
-                    FURINO(1, CurrentIndex) = CutLayerCount   '現在位置を次行かな指定開始点に
-                    FURINO(0, CurrentIndex + 1) = CutLayerCount + 1 '現在位置を次行かな指定終了点に
+                    FURINO(1, CurrentIndex) = InnerIndex   '現在位置を次行かな指定開始点に
+                    FURINO(0, CurrentIndex + 1) = InnerIndex + 1 '現在位置を次行かな指定終了点に
                     ' Number of kana given to the next line, in proportion to the characters that
                     ' move. Example: a run over characters 11 to 14 with 8 kana, cut after 12,
                     ' gives 8 * (14 - 12) / 4 = 4 kana moved.
-                    _matchPosition = Len(FURIS(CurrentIndex + 1)) * (FURINO(1, CurrentIndex + 1) - CutLayerCount) / (FURINO(1, CurrentIndex + 1) - FURINO(0, CurrentIndex) + 1) '追加するかな文字の位置
+                    _matchPosition = Len(FURIS(CurrentIndex + 1)) * (FURINO(1, CurrentIndex + 1) - InnerIndex) / (FURINO(1, CurrentIndex + 1) - FURINO(0, CurrentIndex) + 1) '追加するかな文字の位置
                     ' Clamped so that both parts keep at least one kana.
                     If _matchPosition < 1 Then
                         _matchPosition = 1

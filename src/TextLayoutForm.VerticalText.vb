@@ -640,10 +640,10 @@ SEGOUT:
             SDTEX = ""
             GoTo NEXTCHAR
         End If
-        ' OUTLY is parked in MeasureOnlySaved while the strike and underline are written on layer
-        ' 11. It must be restored before MeasureOnlySaved is reused to hold FigureFlag;
+        ' OUTLY is parked in SavedValue while the strike and underline are written on layer
+        ' 11. It must be restored before SavedValue is reused to hold FigureFlag;
         ' swapping these steps would lose OUTLY.
-        MeasureOnlySaved = OUTLY
+        SavedValue = OUTLY
         OUTLY = 11
         If StrikeFlag > 0 Then
             Call GOSUBTXTSTR()
@@ -652,8 +652,8 @@ SEGOUT:
         If TXTUND > 0 Then
             Call GOSUBTXTUND()
         End If
-        OUTLY = MeasureOnlySaved
-        MeasureOnlySaved = FigureFlag
+        OUTLY = SavedValue
+        SavedValue = FigureFlag
         ' FigureFlag is forced to 1 only while the furigana are written, then put back.
         FigureFlag = 1
 
@@ -661,7 +661,7 @@ SEGOUT:
             Call GOSUBFURIOUT()
         End If
 
-        FigureFlag = MeasureOnlySaved
+        FigureFlag = SavedValue
 
     End Sub
 
@@ -904,7 +904,7 @@ SEGOUT:
         End If
         FURICENT2 = FURICENT2 + ITAHOSEI / TPICH2
 
-        CutLayerCount = Len(FURIS(FURIMC))
+        InnerIndex = Len(FURIS(FURIMC))
         If LengthFactorA < 2 Then
             SpacingFactor1 = LengthFactorA
             SpacingFactor2 = LengthFactorA
@@ -916,27 +916,27 @@ SEGOUT:
         End If
         ' A single reading character keeps whatever step was left, but its offset factor is 1 -
         ' 0.5 - 0.5 = 0, so the step has no effect.
-        If CutLayerCount > 1 Then
-            FURIP1 = FURIL1 / (CutLayerCount - 0.9999)
+        If InnerIndex > 1 Then
+            FURIP1 = FURIL1 / (InnerIndex - 0.9999)
             ' The step never falls below the reading height in base-character units, so the
             ' reading characters do not overlap.
             If FURIP1 < FURITH * FitFactor / (TLEN / SpacingFactor1) Then
                 FURIP1 = FURITH * FitFactor / (TLEN / SpacingFactor1)
             End If
-            FURIP2 = FURIL2 / (CutLayerCount - 0.9999)
+            FURIP2 = FURIL2 / (InnerIndex - 0.9999)
             If FURIP2 < FURITH * FitFactor / (TLEN / SpacingFactor2) Then
                 FURIP2 = FURITH * FitFactor / (TLEN / SpacingFactor2)
             End If
         End If
-        For CurrentIndex = 1 To CutLayerCount
+        For CurrentIndex = 1 To InnerIndex
             FURIALL = FURIALL & Mid(FURIS(FURIMC), CurrentIndex, 1)
             ' Offsets are symmetric about the centre, e.g. three characters get -1, 0 and 1 steps.
             ' Rows 0 and 1 use the first pitch, rows 2 and 3 the second. FURIALL grows across
             ' lines, so FURIXY needs room for every reading character.
-            FURIXY(0, Len(FURIALL)) = CenterX + (TextEndX - CenterX) / SpacingFactor1 * (FURICENT1 + FURIP1 * (CurrentIndex - CutLayerCount / 2 - 0.5))
-            FURIXY(1, Len(FURIALL)) = CenterY + (TextEndY - CenterY) / SpacingFactor1 * (FURICENT1 + FURIP1 * (CurrentIndex - CutLayerCount / 2 - 0.5))
-            FURIXY(2, Len(FURIALL)) = CenterX + (TextEndX - CenterX) / SpacingFactor2 * (FURICENT2 + FURIP2 * (CurrentIndex - CutLayerCount / 2 - 0.5))
-            FURIXY(3, Len(FURIALL)) = CenterY + (TextEndY - CenterY) / SpacingFactor2 * (FURICENT2 + FURIP2 * (CurrentIndex - CutLayerCount / 2 - 0.5))
+            FURIXY(0, Len(FURIALL)) = CenterX + (TextEndX - CenterX) / SpacingFactor1 * (FURICENT1 + FURIP1 * (CurrentIndex - InnerIndex / 2 - 0.5))
+            FURIXY(1, Len(FURIALL)) = CenterY + (TextEndY - CenterY) / SpacingFactor1 * (FURICENT1 + FURIP1 * (CurrentIndex - InnerIndex / 2 - 0.5))
+            FURIXY(2, Len(FURIALL)) = CenterX + (TextEndX - CenterX) / SpacingFactor2 * (FURICENT2 + FURIP2 * (CurrentIndex - InnerIndex / 2 - 0.5))
+            FURIXY(3, Len(FURIALL)) = CenterY + (TextEndY - CenterY) / SpacingFactor2 * (FURICENT2 + FURIP2 * (CurrentIndex - InnerIndex / 2 - 0.5))
 
 
             CharAdvance = FURIXY(0, Len(FURIALL))

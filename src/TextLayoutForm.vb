@@ -238,7 +238,7 @@ Partial Class TextLayoutForm
     Private CANCELMEMO As Short
     Private SHNAME As String
     Private ProgressMarks As String
-    Private _overwriteWarning As String
+    Private _warningText As String
     Private KEISW As Short
     Private _listIndex As Short
     Private _selectedSheetCount As Short
@@ -250,7 +250,7 @@ Partial Class TextLayoutForm
     ''' </summary>
     Private _sheetIndices(999) As Short
     Private _versionTag As String
-    Private CutLayerCount As Short
+    Private InnerIndex As Short
     Private CurrentIndex As Short
     Private ScratchShort As Short
     Private PreviousWidth As Single
@@ -404,7 +404,7 @@ Partial Class TextLayoutForm
     Private DrawingCount As Integer
     Private KEISENSW As Short 'CADの線種を使用[1]しない[0]
     Private FigureFlag As Short 'CADの図形をそのまま読込[1] 図面枠の内側のみ[0]
-    Private MeasureOnlySaved As Short
+    Private SavedValue As Short
     Private FontCount As Short ''SXFフォントデータ復活用
     Private RDIR As String
     Private RESFILE As String
@@ -587,7 +587,7 @@ Partial Class TextLayoutForm
     Private OLS As Single
     Private OTS As Single
     Private OHS As Single
-    Private Balance As Short
+    Private LineVisible As Short
     Private PlacementRow As Short
     Private PlacementColumn As Short
     Private _colorValue As Integer
