@@ -36,15 +36,10 @@ Partial Friend Class TextLayoutForm
         If StyleType = -2 Then
             LineWriteMode = 0
         End If
-        If StyleType = -2 Then
-            LineWriteMode = 0
-        End If
         ' Row 2 marks the line types in use, and LineWriteMode here ranges 0 to 8.
         ComponentUsage(2, LineWriteMode) = 1
         '----------------色
-        _colorValue = _colorValue
         MapColorToIndex()
-        ColourCount = ColourCount
         ' Weight/4 is taken as points and turned into hundredths of a mm, rounded half up: Weight
         ' 4 gives 35.28, stored as 35; Weight 10 gives 88.19, stored as 88.
         DxWeight = Int(Weight / 4 * 25.4 / 72 * 100 + 0.5)

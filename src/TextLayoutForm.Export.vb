@@ -449,7 +449,7 @@ WriteFeature:
 		WriteGroupString(GroupCode, _entityType)
 		If Acad2000Flag = 1 Then
 			GroupCode = 5
-			WriteGroupString(GroupCode, CStr(0))
+			WriteGroupString(GroupCode, "0")
 			Acad2000Handle = Acad2000Handle + 1
 			GroupCode = 100
 			WriteGroupString(GroupCode, "AcDbEntity")

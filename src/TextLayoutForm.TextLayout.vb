@@ -537,7 +537,6 @@ SYAMEN2:
                 PlacementColumn = 0
                 EndY = EndY + TextHeight
             End If
-            StartY2 = StartY2
         End If
         GOSUBTEXTOUT() 'データセット
     End Sub
