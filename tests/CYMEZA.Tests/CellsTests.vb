@@ -1,7 +1,7 @@
 Imports NPOI.SS.UserModel
 Imports NPOI.SS.Util
 
-''' <summary>Job 4a, 4b and 4d: a sheet's borders and cell texts. The sheets are grids of columns
+''' <summary>A sheet's borders and cell texts. The sheets are grids of columns
 ''' 7.4 mm wide and rows 12.7 mm high, so with the program's origin (50, 50) on an A3 sheet
 ''' (297 mm high) column edge c lies at x = 50 + 7.4c and row edge r at y = 247 - 12.7r.</summary>
 Module CellsTests

@@ -1,4 +1,4 @@
-''' <summary>Job 6: the DXF's form, chosen by 参照.DXF in the start folder.</summary>
+''' <summary>The DXF's form, chosen by 参照.DXF in the start folder.</summary>
 Module DxfFormTests
     ''' <summary>Converts a sheet with a bordered, written cell and a rectangle, the program started in START.</summary>
     Function ConvertFrom(ByVal start As String) As String

@@ -1,6 +1,6 @@
 Imports NPOI.SS.UserModel
 
-''' <summary>Jobs 4e, 4f, 5 and 7 and the overwrite warning: what a conversion asks and what it leaves.</summary>
+''' <summary>The narrow text, the end question, cancel, closing and the overwrite warning: what a conversion asks and what it leaves.</summary>
 Module FlowTests
     Function Has(ByVal dir As String, ByVal ParamArray names As String()) As Boolean
         Return names.All(Function(n) File.Exists(Path.Combine(dir, n)))

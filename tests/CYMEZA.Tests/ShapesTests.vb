@@ -3,7 +3,7 @@ Imports NPOI.SS.UserModel
 Imports NPOI.XSSF.UserModel
 Imports NPOI.HSSF.UserModel
 
-''' <summary>Job 4c: shapes, from .xlsx and .xls drawings. Shapes sit on the grid of CellsTests.</summary>
+''' <summary>Shapes, from .xlsx and .xls drawings. Shapes sit on the grid of CellsTests.</summary>
 Module ShapesTests
     ''' <summary>A 1 x 1 PNG.</summary>
     ReadOnly Png As Byte() = System.Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAAAEAAAABCAYAAAAfFcSJAAAADUlEQVR42mP8z8DwHwAFBQIAX8jx0gAAAABJRU5ErkJggg==")

@@ -1,7 +1,7 @@
 Imports NPOI.SS.UserModel
 
 Module StartTests
-    ''' <summary>Job 1: the free edition opens with its limits halved, since July 2014 is past.</summary>
+    ''' <summary>The free edition opens with its limits halved, since July 2014 is past.</summary>
     Public Sub WindowOpensAsExpiredFreeEdition()
         Dim f As CYMEZA.TextLayoutForm = StartForm()
         Check(f.Text = "エクセル to SXF VB2010 フリー版Ver4.3", "title: " & f.Text)
