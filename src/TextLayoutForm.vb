@@ -15,8 +15,6 @@ Partial Class TextLayoutForm
 	End Sub
 	'フォームがコンポーネントの一覧をクリーンアップするために dispose をオーバーライドします。
 	<System.Diagnostics.DebuggerNonUserCode()> Protected Overloads Overrides Sub Dispose(ByVal Disposing As Boolean)
-		' Contained components are released only on an explicit Dispose, not from the finalizer
-		' path. The base Dispose runs in both cases.
 		If Disposing Then
 			If Not components Is Nothing Then
 				components.Dispose()
@@ -167,9 +165,6 @@ Partial Class TextLayoutForm
 		Me.PerformLayout()
 	End Sub
 #End Region
-    ''' <summary>
-    ''' This field is Public, so other forms can set it as well as this one.
-    ''' </summary>
     Public GBLINCANCELFLAG As Boolean
     ''' <summary>
     ''' The Excel process is started here, as a field initializer, so it runs on every construction
@@ -184,10 +179,6 @@ Partial Class TextLayoutForm
     ''' this line runs.
     ''' </summary>
     Dim xlBook As Object = xlApp.Workbooks
-    ''' <summary>
-    ''' This stays Nothing until a worksheet is assigned. Any member call on it before then fails at
-    ''' run time.
-    ''' </summary>
     Dim xlSheet As Object = Nothing
     Dim _shape As Object
     Dim _excelVersion As Single
@@ -244,10 +235,6 @@ Partial Class TextLayoutForm
     Private _selectedSheetCount As Short
     Private NAKANUKI As Short
     Private _extensions(2) As String
-    ''' <summary>
-    ''' VB array bounds are inclusive upper indices, so this holds 1000 entries, 0 to 999. Values
-    ''' are Short, so each must fit in -32768 to 32767.
-    ''' </summary>
     Private _sheetIndices(999) As Short
     Private _versionTag As String
     Private InnerIndex As Short
@@ -268,10 +255,6 @@ Partial Class TextLayoutForm
     Private ENDM As Short
     Private _progressCounter As Short
     Private _displayText As String
-    ''' <summary>
-    ''' XWIDE, YWIDE and the other Short coordinates are limited to 32767. Assigning a larger value
-    ''' throws OverflowException instead of wrapping.
-    ''' </summary>
     Private XWIDE As Short 'CADの横幅
     Private GroupCode As Short
     Private YWIDE As Short 'CADの縦幅
@@ -287,10 +270,6 @@ Partial Class TextLayoutForm
     Private _closedFlag As Short
     Private PointCount As Short
     Private Y As Short
-    ''' <summary>
-    ''' PointsX, PointsY, SegmentTypes and the first dimension of OutputCoords each have indices 0
-    ''' to 1000, that is 1001 slots. An index above 1000 throws IndexOutOfRangeException.
-    ''' </summary>
     Private PointsX(1000) As Single
     Private PointsY(1000) As Single
     Private StartX2 As Single
@@ -339,9 +318,6 @@ Partial Class TextLayoutForm
     Private AUTOFON(6) As String
     Private LayerNames(18) As String
     Private LineWeightCodes(5) As Short
-    ''' <summary>
-    ''' This is a two-row table, rows 0 and 1, with columns 0 to 30.
-    ''' </summary>
     Private PRFONT(1, 30) As String
     Private LayerCount As Short
     Private OUTLY As Short
@@ -349,10 +325,6 @@ Partial Class TextLayoutForm
     Private LAYX(18) As Short
     Private LAYCUT(18) As Short
     Private _dxfLayer As String
-    ''' <summary>
-    ''' Indices run 0 to 256 inclusive, so there are 257 entries. DxfColorCodes uses the same range,
-    ''' and the two arrays line up by index.
-    ''' </summary>
     Private ColourNames(256) As String
     Private NURIC As Short
     Private SXLCQ1 As Short
@@ -417,10 +389,6 @@ Partial Class TextLayoutForm
     Private ONURI As Short
     Private CosRotation As Single
     Private SinRotation As Single
-    ''' <summary>
-    ''' Arrays declared without bounds are Nothing until a ReDim gives them a size. Indexing one
-    ''' before that throws a NullReferenceException.
-    ''' </summary>
     Private OCC(,) As Single
     Private BeginArrowWidth As Short
     Private BeginArrowLength As Short
@@ -574,10 +542,6 @@ Partial Class TextLayoutForm
     Private MH2 As Short
     Private ReferenceSwitch As Short
     Private KARICOL As Short
-    ''' <summary>
-    ''' The first dimension runs 0 to 3 and the second 0 to 256, the same index range as the colour
-    ''' arrays.
-    ''' </summary>
     Private YTEIG3(3, 256) As Short
     Private INGI As Single
     Private TEXTSTY As String
@@ -591,9 +555,6 @@ Partial Class TextLayoutForm
     Private PlacementRow As Short
     Private PlacementColumn As Short
     Private _colorValue As Integer
-    ''' <summary>
-    ''' This is a one-element array. Only index 0 is valid.
-    ''' </summary>
     Private R(0) As Short
     Private RGB3(3) As Integer
     Private TPICH2 As Single
@@ -639,13 +600,7 @@ Partial Class TextLayoutForm
     Private OBJALLNN As Short
     Private JobCount As Short
     Private CELLNURIN As Short
-    ''' <summary>
-    ''' This has four rows, 0 to 3, for each of up to 1001 columns, 0 to 1000.
-    ''' </summary>
     Private CELNURIC(3, 1000) As Short
-    ''' <summary>
-    ''' ComponentUsage, PX, PY, CE and KETU also start as Nothing and need a ReDim before first use.
-    ''' </summary>
     Private ComponentUsage(,) As Short
     Private PX(,) As Single
     Private PY(,) As Single
