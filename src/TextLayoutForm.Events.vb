@@ -299,10 +299,6 @@ LABEL011:
 
     Private Sub TextLayoutForm_FormClosing(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 
-        ' Cancel is written back unchanged, so closing is never refused.
-        Dim Cancel As Boolean = eventArgs.Cancel
-        Dim UnloadMode As System.Windows.Forms.CloseReason = eventArgs.CloseReason
-
         On Error Resume Next
 
         If INTAPURITA = 0 Then
@@ -328,7 +324,6 @@ LABEL011:
 
         On Error GoTo 0
 
-        eventArgs.Cancel = Cancel
     End Sub
     Private Sub Command1_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Command1.Click
 
