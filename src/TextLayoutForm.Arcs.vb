@@ -696,8 +696,8 @@ TSUGI:
 	Private Sub GOSUBLINEOUT()
 		' Zero-length segments are skipped, and both outputs can be written for one segment.
 		If StartX2 = EndX And StartY2 = EndY Then Exit Sub
-		If DxOutlineEnabled = 1 Then GOSUBDXLINE()
-		If ExportFormat = 1 Then GOSUBSXLINE()
+		If DxfOutputEnabled = 1 Then GOSUBDXLINE()
+		If SxfOutputEnabled = 1 Then GOSUBSXLINE()
 	End Sub
 	
 End Class

@@ -222,12 +222,12 @@ Routine:
     ''' DXF and SXF outputs are independent, and both may be written for the same line.
     ''' </summary>
     Private Sub GOSUBLINEOUTKEI()
-        If DxOutlineEnabled = 1 Then
+        If DxfOutputEnabled = 1 Then
             _dxfLayer = LayerNames(OUTLY)
             _dxfLineStyle = DxfLineStyles(DxfLineStyleCodes(LineWriteMode)) : LineCapState = DxfColorCodes(ColourCount)
             GOSUBDXLINE()
         End If
-        If ExportFormat = 1 Then GOSUBSXLINE()
+        If SxfOutputEnabled = 1 Then GOSUBSXLINE()
     End Sub
 
     Private Sub GOSUBROWS()

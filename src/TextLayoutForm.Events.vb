@@ -121,8 +121,8 @@ Partial Friend Class TextLayoutForm
                 Scale = 1
             Next
 
-            DxOutlineEnabled = 1
-            ExportFormat = 1
+            DxfOutputEnabled = 1
+            SxfOutputEnabled = 1
 
             _displayText = "ありません"
             MsgBox("設定ファイルがないので" & Chr(13) & "プログラム内蔵の設定で変換します!!", MsgBoxStyle.Exclamation)
@@ -150,8 +150,8 @@ LABEL021:
             DxfTempPath = "DXFTMP.tmp"
         End If
 
-        DxOutlineEnabled = 1
-        ExportFormat = 1
+        DxfOutputEnabled = 1
+        SxfOutputEnabled = 1
 
         ' SEIDOK and SEIDOM are held in the range 0 to 1.
         If SEIDOK < 0 Then
@@ -303,11 +303,11 @@ LABEL011:
 
         If INTAPURITA = 0 Then
 
-            If DxOutlineEnabled = 1 Then
+            If DxfOutputEnabled = 1 Then
                 CreateObject("scripting.filesystemObject").deletefile(RDIR & DxfTempPath)
             End If
 
-            If ExportFormat = 1 Then
+            If SxfOutputEnabled = 1 Then
                 CreateObject("scripting.filesystemObject").deletefile(RDIR & SxfTempPath)
             End If
 
@@ -327,7 +327,7 @@ LABEL011:
     End Sub
     Private Sub Command1_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Command1.Click
 
-        If DxOutlineEnabled = 1 Then '1=OK 0=NO
+        If DxfOutputEnabled = 1 Then '1=OK 0=NO
 
             _outputTypeCount = 1
             ' Extensions are stored from index 1; with both outputs on, 1 is ".dxf" and 2 is
@@ -337,7 +337,7 @@ LABEL011:
             _outputTypeCount = 0
         End If
 
-        If ExportFormat = 1 Then '1=OK 0=NO
+        If SxfOutputEnabled = 1 Then '1=OK 0=NO
 
             _outputTypeCount = _outputTypeCount + 1
             _extensions(_outputTypeCount) = ".sfc"
@@ -480,13 +480,13 @@ LABEL018:
             On Error Resume Next
             If INTAPURITA > -1 Then
 
-                If DxOutlineEnabled = 1 Then
+                If DxfOutputEnabled = 1 Then
 
                     CreateObject("scripting.filesystemObject").deletefile(RDIR & DxfTempPath)
 
                 End If
 
-                If ExportFormat = 1 Then
+                If SxfOutputEnabled = 1 Then
 
                     CreateObject("scripting.filesystemObject").deletefile(RDIR & SxfTempPath)
 

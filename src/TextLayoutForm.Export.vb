@@ -5,8 +5,8 @@ Partial Friend Class TextLayoutForm
 		' RENKA 1 writes one polyline. Otherwise each nonzero segment becomes a separate line.
 		If RENKA = 1 Then
 			' LineCapState holds the colour code set by the last entity header written.
-			If DxOutlineEnabled = 1 And LineCapState > -1 Then GOSUBDXPOLY()
-			If ExportFormat = 1 Then GOSUBSXPOLY()
+			If DxfOutputEnabled = 1 And LineCapState > -1 Then GOSUBDXPOLY()
+			If SxfOutputEnabled = 1 Then GOSUBSXPOLY()
 		Else
 			' Closing copies the first point into slot PointCount, so the arrays need PointCount +
 			' 1 entries.
@@ -21,8 +21,8 @@ Partial Friend Class TextLayoutForm
 					EndX = PointsX(CurrentIndex + 1)
 					StartY2 = PointsY(CurrentIndex)
 					EndY = PointsY(CurrentIndex + 1)
-					If DxOutlineEnabled = 1 Then GOSUBDXLINE()
-					If ExportFormat = 1 Then GOSUBSXLINE()
+					If DxfOutputEnabled = 1 Then GOSUBDXLINE()
+					If SxfOutputEnabled = 1 Then GOSUBSXLINE()
 				End If
 			Next
 		End If
@@ -34,8 +34,8 @@ Partial Friend Class TextLayoutForm
 		' circles become closed 32-segment polygons until it is reset.
 		If FREEC = 0 Then
 			FREEC = 1
-			If DxOutlineEnabled = 1 Then EmitDxfCircle()
-			If ExportFormat = 1 Then EmitSxfCircle()
+			If DxfOutputEnabled = 1 Then EmitDxfCircle()
+			If SxfOutputEnabled = 1 Then EmitSxfCircle()
 		Else
 			_arcSweep = 360
 			PointCount = 32
@@ -46,8 +46,8 @@ Partial Friend Class TextLayoutForm
 				PointsY(CurrentIndex) = ARCY - ARCR * Math.Sin((_arcStartAngle + _arcSweep / PointCount * CurrentIndex) * 6.283184 / 360)
 			Next
 			_closedFlag = 1
-			If DxOutlineEnabled = 1 Then GOSUBDXPOLY()
-			If ExportFormat = 1 Then GOSUBSXPOLY()
+			If DxfOutputEnabled = 1 Then GOSUBDXPOLY()
+			If SxfOutputEnabled = 1 Then GOSUBSXPOLY()
 		End If
 	End Sub
 
@@ -55,8 +55,8 @@ Partial Friend Class TextLayoutForm
 		If ARCR = 0 Or _arcStartAngle = _arcEndAngle Then Exit Sub
 		If FREEA = 0 And RENKA = 0 Then
 			FREEA = 1
-			If DxOutlineEnabled = 1 Then EmitDxfArc()
-			If ExportFormat = 1 Then EmitSxfArc()
+			If DxfOutputEnabled = 1 Then EmitDxfArc()
+			If SxfOutputEnabled = 1 Then EmitSxfArc()
 		Else
 			' A step of 11.25 degrees matches the circle's 32 segments. A 90-degree sweep gives 8
 			' segments, and anything under 5 is raised to 5. PointsX/PointsY need PointCount + 1
@@ -68,8 +68,8 @@ Partial Friend Class TextLayoutForm
 				PointsY(CurrentIndex) = ARCY - ARCR * Math.Sin((_arcStartAngle + _arcSweep / PointCount * CurrentIndex) * 6.283184 / 360)
 			Next
 			_closedFlag = 0
-			If DxOutlineEnabled = 1 Then GOSUBDXPOLY()
-			If ExportFormat = 1 Then GOSUBSXPOLY()
+			If DxfOutputEnabled = 1 Then GOSUBDXPOLY()
+			If SxfOutputEnabled = 1 Then GOSUBSXPOLY()
 		End If
 	End Sub
 
@@ -77,13 +77,13 @@ Partial Friend Class TextLayoutForm
 		If ARCRX = 0 And ARCRY = 0 Then Exit Sub
 		If FREEC = 0 Then
 			FREEC = 1
-			If DxOutlineEnabled = 1 Then EmitDxfEllipse()
-			If ExportFormat = 1 Then EmitSxfEllipse()
+			If DxfOutputEnabled = 1 Then EmitDxfEllipse()
+			If SxfOutputEnabled = 1 Then EmitSxfEllipse()
 		Else
 			' Uses the PointsX/PointsY and PointCount already filled by the caller; nothing is
 			' computed here.
-			If DxOutlineEnabled = 1 Then GOSUBDXPOLY()
-			If ExportFormat = 1 Then GOSUBSXPOLY()
+			If DxfOutputEnabled = 1 Then GOSUBDXPOLY()
+			If SxfOutputEnabled = 1 Then GOSUBSXPOLY()
 		End If
 	End Sub
 
@@ -93,11 +93,11 @@ Partial Friend Class TextLayoutForm
 		If ARCRX = 0 And ARCRY = 0 Or _arcStartAngle = _arcEndAngle Then Exit Sub
 		If FREEA = 0 And RENKA = 0 Then
 			FREEA = 1
-			If DxOutlineEnabled = 1 Then EmitDxfEllipse()
-			If ExportFormat = 1 Then GOSUBSXELARC()
+			If DxfOutputEnabled = 1 Then EmitDxfEllipse()
+			If SxfOutputEnabled = 1 Then GOSUBSXELARC()
 		Else
-			If DxOutlineEnabled = 1 Then GOSUBDXPOLY()
-			If ExportFormat = 1 Then GOSUBSXPOLY()
+			If DxfOutputEnabled = 1 Then GOSUBDXPOLY()
+			If SxfOutputEnabled = 1 Then GOSUBSXPOLY()
 		End If
 	End Sub
 

@@ -29,8 +29,8 @@ Partial Class TextLayoutForm
 			YOffset = 0.5
 			XOffset = 1
 			ZENHAN = 1
-			DxOutlineEnabled = 1
-			ExportFormat = 1
+			DxfOutputEnabled = 1
+			SxfOutputEnabled = 1
 			Scale = 1
 			YOUSHI = 3
 			XWIDE = 420
@@ -94,8 +94,8 @@ Partial Class TextLayoutForm
 			HorizontalRatio2 = 1
 			VerticalRatio1 = 1
 			VerticalRatio2 = 1
-			DxOutlineEnabled = 1
-			ExportFormat = 1
+			DxfOutputEnabled = 1
+			SxfOutputEnabled = 1
 			
 		Else
 			'***************************************
@@ -202,9 +202,9 @@ L1:
 							ElseIf CurrentLine = "FURIGANA" Then
 								FURIGANA = Abs(Val(_fieldValues(2))) '40 8
 							ElseIf CurrentLine = "DXF" Then
-								DxOutlineEnabled = Abs(Val(_fieldValues(2))) '40 8
+								DxfOutputEnabled = Abs(Val(_fieldValues(2))) '40 8
 							ElseIf CurrentLine = "SXF" Then
-								ExportFormat = Abs(Val(_fieldValues(2))) '40 8
+								SxfOutputEnabled = Abs(Val(_fieldValues(2))) '40 8
 							ElseIf CurrentLine = "KEISEN" Then
 								SEIDOK = Abs(Val(_fieldValues(2))) '40 8
 							ElseIf CurrentLine = "MOZI" Then

@@ -42,8 +42,8 @@ Partial Friend Class TextLayoutForm
 		STANFONT = CStr(xlApp.StandardFont)
 		STANFONTSIZE = CSng(xlApp.StandardFontSize)
 		' File numbers 2 and 3 are fixed, and the output steps below write to these numbers.
-		If DxOutlineEnabled = 1 Then Call FileOpen(2, RDIR & DxfTempPath, 2) 'データの読み込み
-		If ExportFormat = 1 Then Call FileOpen(3, RDIR & SxfTempPath, 2)
+		If DxfOutputEnabled = 1 Then Call FileOpen(2, RDIR & DxfTempPath, 2) 'データの読み込み
+		If SxfOutputEnabled = 1 Then Call FileOpen(3, RDIR & SxfTempPath, 2)
 		'
 		'幅　SXF設定
 		'
@@ -66,8 +66,8 @@ Partial Friend Class TextLayoutForm
 		FileClose() '全て閉じる
 		' FileClose with no argument closes every open file number, so files 2 and 3 are finished
 		' before the feature list and the header are written.
-		If ExportFormat = 1 Then WriteFeatureList()
-		If DxOutlineEnabled = 1 Then WriteDxfHeader()
+		If SxfOutputEnabled = 1 Then WriteFeatureList()
+		If DxfOutputEnabled = 1 Then WriteDxfHeader()
 		FileClose() '全て閉じる
 		' The cancel state is saved before Form1 closes and put back afterwards, so closing the
 		' progress form cannot change what the caller receives.
@@ -108,8 +108,8 @@ Partial Friend Class TextLayoutForm
 		'制御変数
 		'
 		If PCUT <> 1 Then PCUT = 0 'sdcadmi
-		DxOutlineEnabled = 1
-		ExportFormat = 1
+		DxfOutputEnabled = 1
+		SxfOutputEnabled = 1
 		BlackWhiteMode = 2 '初期なのでカラー
 		Scale = 1 '初期設定で要素出力
 		YOUSHI = 3 ' v3(4 ' v1(A4

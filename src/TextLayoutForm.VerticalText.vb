@@ -627,10 +627,10 @@ SEGOUT:
             End If
         End If
 
-        If ExportFormat = 1 Then
+        If SxfOutputEnabled = 1 Then
             Call GOSUBSXTEXT()
         End If
-        If DxOutlineEnabled = 1 Then
+        If DxfOutputEnabled = 1 Then
             Call GOSUBDXTEXT()
         End If
 
@@ -790,13 +790,13 @@ SEGOUT:
     Private Sub PlaceFuriganaHorizontal()
 
 
-        If ExportFormat = 1 Then
+        If SxfOutputEnabled = 1 Then
 
             StartX = FURIXY(0, FURIMC) + _arcCenterX
             StartY = FURIXY(1, FURIMC) + ARCY
             Call GOSUBSXTEXT()
         End If
-        If DxOutlineEnabled = 1 Then
+        If DxfOutputEnabled = 1 Then
 
             DxEndX = FURIXY(2, FURIMC) + _arcCenterX
             DxEndY = FURIXY(3, FURIMC) + ARCY
@@ -813,13 +813,13 @@ SEGOUT:
     Private Sub GOSUBFURIV()
 
 
-        If ExportFormat = 1 Then
+        If SxfOutputEnabled = 1 Then
 
             StartX = FURIXY(0, FURIMC) + _arcCenterX
             StartY = FURIXY(1, FURIMC) + ARCY
             Call GOSUBSXTEXT()
         End If
-        If DxOutlineEnabled = 1 Then
+        If DxfOutputEnabled = 1 Then
 
             DxEndX = FURIXY(2, FURIMC) + _arcCenterX
             DxEndY = FURIXY(3, FURIMC) + ARCY

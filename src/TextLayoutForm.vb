@@ -278,7 +278,7 @@ Partial Class TextLayoutForm
     Private EndY As Single
     Private SxfTempPath As String
     Private DxfTempPath As String
-    Private DxOutlineEnabled As Short
+    Private DxfOutputEnabled As Short
     Private ZENHAN As Short
     Private TEIGICUT As Short
     Private BlackWhiteMode As Short
@@ -288,7 +288,7 @@ Partial Class TextLayoutForm
     Private _lineBreak As Short
     Private HANKAKU As Short
     Private FURIGANA As Short
-    Private ExportFormat As Short
+    Private SxfOutputEnabled As Short
     Private CELLNURI As Short
     Private FONTA As Short
     Private _rotate90 As Short
