@@ -176,16 +176,7 @@ Dos4:
 				PrintLine(2, CurrentLine)
 			Loop
 		Else
-			CharAdvance = DXFONN
-			CurrentLine = DXFON(1)
-			CurrentLine = DXFON(2)
-			CurrentLine = DXFON(3)
-			CurrentLine = DXFON(4)
-			CurrentLine = DXFON(5)
 			CurrentLine = DXFON(6)
-			CharAdvance = DXFONT(1)
-			CharAdvance = DXFONT(2)
-			CharAdvance = DXFONT(3)
 			CharAdvance = DXFONT(3)
 			Module1.WriteDxfHeader(RDIR, WORKFILE, SHNAME, Scale, XWIDE, YWIDE)
 			For CurrentIndex = 1 To 8

@@ -467,8 +467,6 @@ Partial Friend Class TextLayoutForm
         If TextContent = "" Then Exit Sub '文字列が空欄の時は役割終わり
         ' Distributed vertical alignment (3) is placed as middle.
         If AlignY = 3 Then AlignY = 1
-        CharAdvance = TLEN
-        CharAdvance = LineLengthFactor
         CharAdvance = TextWidth
         TextHeight = MAINTH
         GOSUBTEXC() '変数の修正

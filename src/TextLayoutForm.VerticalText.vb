@@ -939,9 +939,6 @@ SEGOUT:
             FURIXY(3, Len(FURIALL)) = CenterY + (TextEndY - CenterY) / SpacingFactor2 * (FURICENT2 + FURIP2 * (CurrentIndex - InnerIndex / 2 - 0.5))
 
 
-            CharAdvance = FURIXY(0, Len(FURIALL))
-            CharAdvance = FURIXY(1, Len(FURIALL))
-            CharAdvance = FURIXY(2, Len(FURIALL))
             CharAdvance = FURIXY(3, Len(FURIALL))
         Next CurrentIndex
 
