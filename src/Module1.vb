@@ -222,7 +222,7 @@ Bottom:
     ''' text is cut, not rounded. 1.5 gives "1.5000000000", -0.25 gives "-0.250000000", and 3 gives
     ''' "3.0000000000".
     ''' </summary>
-    Function FormatMultiplier(ByRef BAI As Single) As String
+    Function FormatReal(ByRef BAI As Single) As String
 
         Dim RETSTR As String
 
@@ -247,7 +247,7 @@ Bottom:
         If BAI < 0 Then RETSTR = "-" & RETSTR
         If Len(RETSTR) > 12 Then RETSTR = Mid(RETSTR, 1, 12)
 
-        FormatMultiplier = RETSTR
+        FormatReal = RETSTR
 
     End Function
 
@@ -290,7 +290,7 @@ Bottom:
 
         If InStr(BAISTR, "9999") > 0 And Math.Abs(BAI) > 0.1 Then BAISTR = Str(Int(BAI * 10000! + 0.5) / 10000)
         ' Exponent form becomes at most six decimals, so 1E-07 is written as 0. Unlike
-        ' FormatMultiplier, the sign and Str's leading space are kept.
+        ' FormatReal, the sign and Str's leading space are kept.
         If InStr(BAISTR, "E-") > 0 Then BAISTR = Format(BAI, "0.######")
         WriteGroupString(G, BAISTR)
 

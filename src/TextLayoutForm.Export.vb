@@ -109,7 +109,7 @@ Partial Friend Class TextLayoutForm
 		LineBuffer = "line_feature("
 		BuildLayerSelection()
 		AppendWeightArgs()
-		FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier((OriginX + StartX2) * Scale) & "','" & FormatMultiplier((YWIDE - OriginY - StartY2) * Scale) & "','" & FormatMultiplier((OriginX + EndX) * Scale) & "','" & FormatMultiplier((YWIDE - OriginY - EndY) * Scale) & "')"
+		FeatureBuffer = FeatureBuffer & "'" & FormatReal((OriginX + StartX2) * Scale) & "','" & FormatReal((YWIDE - OriginY - StartY2) * Scale) & "','" & FormatReal((OriginX + EndX) * Scale) & "','" & FormatReal((YWIDE - OriginY - EndY) * Scale) & "')"
 		WriteSxfRecord()
 	End Sub
 
@@ -144,7 +144,7 @@ WriteFeature:
 		LineBuffer = "circle_feature("
 		BuildLayerSelection()
 		AppendWeightArgs()
-		FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier((OriginX + _arcCenterX) * Scale) & "','" & FormatMultiplier((YWIDE - OriginY - ARCY) * Scale) & "','" & FormatMultiplier(ARCR * Scale) & "')"
+		FeatureBuffer = FeatureBuffer & "'" & FormatReal((OriginX + _arcCenterX) * Scale) & "','" & FormatReal((YWIDE - OriginY - ARCY) * Scale) & "','" & FormatReal(ARCR * Scale) & "')"
 		WriteSxfRecord()
 	End Sub
 
@@ -153,8 +153,8 @@ WriteFeature:
 		LineBuffer = "arc_feature("
 		BuildLayerSelection()
 		AppendWeightArgs()
-		FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier((OriginX + _arcCenterX) * Scale) & "','" & FormatMultiplier((YWIDE - OriginY - ARCY) * Scale) & "','" & FormatMultiplier(ARCR * Scale) & "'," & FormatQuotedInteger(0) & ","
-		FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier(_arcStartAngle) & "','" & FormatMultiplier(_arcEndAngle) & "')"
+		FeatureBuffer = FeatureBuffer & "'" & FormatReal((OriginX + _arcCenterX) * Scale) & "','" & FormatReal((YWIDE - OriginY - ARCY) * Scale) & "','" & FormatReal(ARCR * Scale) & "'," & FormatQuotedInteger(0) & ","
+		FeatureBuffer = FeatureBuffer & "'" & FormatReal(_arcStartAngle) & "','" & FormatReal(_arcEndAngle) & "')"
 		WriteSxfRecord()
 	End Sub
 
@@ -177,7 +177,7 @@ WriteFeature:
 			If RotationAngle < 0 Then RotationAngle += 360
 			LengthFactorA = ARCRX
 		End If
-		FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier((OriginX + _arcCenterX) * Scale) & "','" & FormatMultiplier((YWIDE - OriginY - ARCY) * Scale) & "','" & FormatMultiplier(RunLength * Scale) & "','" & FormatMultiplier(LengthFactorA * Scale) & "','" & FormatMultiplier(RotationAngle) & "')"
+		FeatureBuffer = FeatureBuffer & "'" & FormatReal((OriginX + _arcCenterX) * Scale) & "','" & FormatReal((YWIDE - OriginY - ARCY) * Scale) & "','" & FormatReal(RunLength * Scale) & "','" & FormatReal(LengthFactorA * Scale) & "','" & FormatReal(RotationAngle) & "')"
 		WriteSxfRecord()
 	End Sub
 
@@ -205,8 +205,8 @@ WriteFeature:
 			RotationAngle = 90 - _rotation
 			If RotationAngle < 0 Then RotationAngle += 360
 		End If
-		FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier((OriginX + _arcCenterX) * Scale) & "','" & FormatMultiplier((YWIDE - OriginY - ARCY) * Scale) & "','" & FormatMultiplier(RunLength * Scale) & "','" & FormatMultiplier(LengthFactorA * Scale) & "'," & FormatQuotedInteger(0) & ",'" & FormatMultiplier(RotationAngle) & "','"
-		FeatureBuffer = FeatureBuffer & FormatMultiplier(_arcStartAngle) & "','" & FormatMultiplier(_arcEndAngle) & "')"
+		FeatureBuffer = FeatureBuffer & "'" & FormatReal((OriginX + _arcCenterX) * Scale) & "','" & FormatReal((YWIDE - OriginY - ARCY) * Scale) & "','" & FormatReal(RunLength * Scale) & "','" & FormatReal(LengthFactorA * Scale) & "'," & FormatQuotedInteger(0) & ",'" & FormatReal(RotationAngle) & "','"
+		FeatureBuffer = FeatureBuffer & FormatReal(_arcStartAngle) & "','" & FormatReal(_arcEndAngle) & "')"
 		WriteSxfRecord()
 	End Sub
 
@@ -234,7 +234,7 @@ WriteFeature:
 		For CurrentIndex = 0 To PointCount
 			DrawX = PointsX(CurrentIndex)
 			If _closedFlag = 1 And CurrentIndex = PointCount Then DrawX = PointsX(0)
-			CurrentLine = FormatMultiplier((OriginX + DrawX) * Scale)
+			CurrentLine = FormatReal((OriginX + DrawX) * Scale)
 			If CurrentIndex < PointCount Then
 				CurrentLine &= ","
 			Else
@@ -245,7 +245,7 @@ WriteFeature:
 		For CurrentIndex = 0 To PointCount
 			DrawY = PointsY(CurrentIndex)
 			If _closedFlag = 1 And CurrentIndex = PointCount Then DrawY = PointsY(0)
-			CurrentLine = FormatMultiplier((YWIDE - OriginY - DrawY) * Scale)
+			CurrentLine = FormatReal((YWIDE - OriginY - DrawY) * Scale)
 			If CurrentIndex < PointCount Then
 				CurrentLine &= ","
 			Else

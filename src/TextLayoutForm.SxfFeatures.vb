@@ -147,9 +147,9 @@ Partial Friend Class TextLayoutForm
                     Next CurrentIndex
                     GMAIN = GMAIN & ")')"
                     If ONURI = 1 Then
-                        GMAIN = "fill_area_style_hatching_feature(" & FormatQuotedInteger(LAYCUT(11)) & ",'1','(" & SEITXT(NURILC) & ",1,2,0.000000,0.000000," & FormatMultiplier(Scale * 1.5) & ",45.0000000000000)'," & GMAIN '.5.5
+                        GMAIN = "fill_area_style_hatching_feature(" & FormatQuotedInteger(LAYCUT(11)) & ",'1','(" & SEITXT(NURILC) & ",1,2,0.000000,0.000000," & FormatReal(Scale * 1.5) & ",45.0000000000000)'," & GMAIN '.5.5
                     End If
-                    If NURISW = 2 And ONURI = 0 Then GMAIN = "fill_area_style_hatching_feature(" & FormatQuotedInteger(LAYCUT(10)) & ",'1','(" & SEITXT(NURILC) & ",1,2,0.000000,0.000000," & FormatMultiplier(Scale / 2) & ",45.0000000000000)'," & GMAIN '.5.5
+                    If NURISW = 2 And ONURI = 0 Then GMAIN = "fill_area_style_hatching_feature(" & FormatQuotedInteger(LAYCUT(10)) & ",'1','(" & SEITXT(NURILC) & ",1,2,0.000000,0.000000," & FormatReal(Scale / 2) & ",45.0000000000000)'," & GMAIN '.5.5
                     If NURISW = 1 And ONURI = 0 Then GMAIN = "fill_area_style_colour_feature(" & FormatQuotedInteger(LAYCUT(10)) & "," & FormatQuotedInteger(NURILC) & "," & GMAIN
                     ' This resets the count so the next NURI record starts a new group at 0.
                     NAKANUKI = -1
@@ -191,7 +191,7 @@ Partial Friend Class TextLayoutForm
         Call WriteFeatureLine()
         GMAIN = "sfig_locate_feature('0',\'" & WORKFILE & SHNAME & "_部分図\','0.000000','0.000000','0.000000','" '.5.5
         ' The reciprocal offsets the Scale applied to coordinates. For example, Scale 2 gives 0.5.
-        CurrentLine = FormatMultiplier(1 / Scale)
+        CurrentLine = FormatReal(1 / Scale)
         GMAIN = GMAIN & CurrentLine & "','" & CurrentLine & "')"
         Call WriteFeatureLine()
 SXFHE220:
@@ -268,9 +268,9 @@ SXFHE220:
             If Len(SDTEX) > 1 Then
                 ' The Y axis is flipped against the sheet height. Example: YWIDE 297, OriginY 0,
                 ' StartY 10 gives 287, before scaling.
-                DrawX = StartX : FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier((OriginX + DrawX) * Scale) & "'," : DrawY = StartY : FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier((YWIDE - OriginY - DrawY) * Scale) & "',"
-                RunLength = TextHeight : FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier(RunLength * Scale) & "',"
-                RunLength = STLEN : FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier(RunLength * Scale) & "',"
+                DrawX = StartX : FeatureBuffer = FeatureBuffer & "'" & FormatReal((OriginX + DrawX) * Scale) & "'," : DrawY = StartY : FeatureBuffer = FeatureBuffer & "'" & FormatReal((YWIDE - OriginY - DrawY) * Scale) & "',"
+                RunLength = TextHeight : FeatureBuffer = FeatureBuffer & "'" & FormatReal(RunLength * Scale) & "',"
+                RunLength = STLEN : FeatureBuffer = FeatureBuffer & "'" & FormatReal(RunLength * Scale) & "',"
                 ' The spare length is spread over the gaps between characters. Example: STLEN 50,
                 ' TextWidth 5, SegmentAdvance 8 and 8 characters gives 10/7, about 1.43. A
                 ' negative result is clamped to 0.
@@ -278,19 +278,19 @@ SXFHE220:
                 If RunLength < 0 Then RunLength = 0
             End If
             If Len(SDTEX) = 1 Then
-                DrawX = StartX : FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier((OriginX + DrawX) * Scale) & "',"
-                DrawY = StartY : FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier((YWIDE - OriginY - DrawY) * Scale) & "',"
-                RunLength = TextHeight : FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier(RunLength * Scale) & "',"
-                RunLength = CharWidth : FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier(RunLength * Scale) & "',"
+                DrawX = StartX : FeatureBuffer = FeatureBuffer & "'" & FormatReal((OriginX + DrawX) * Scale) & "',"
+                DrawY = StartY : FeatureBuffer = FeatureBuffer & "'" & FormatReal((YWIDE - OriginY - DrawY) * Scale) & "',"
+                RunLength = TextHeight : FeatureBuffer = FeatureBuffer & "'" & FormatReal(RunLength * Scale) & "',"
+                RunLength = CharWidth : FeatureBuffer = FeatureBuffer & "'" & FormatReal(RunLength * Scale) & "',"
                 RunLength = 0
             End If
 
         End If
         If SavedAlignX <> 3 Then
-            DrawX = StartX : FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier((OriginX + DrawX) * Scale) & "',"
-            DrawY = StartY : FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier((YWIDE - OriginY - DrawY) * Scale) & "',"
-            RunLength = TextHeight : FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier(RunLength * Scale) & "',"
-            RunLength = STLEN : FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier(RunLength * Scale) & "',"
+            DrawX = StartX : FeatureBuffer = FeatureBuffer & "'" & FormatReal((OriginX + DrawX) * Scale) & "',"
+            DrawY = StartY : FeatureBuffer = FeatureBuffer & "'" & FormatReal((YWIDE - OriginY - DrawY) * Scale) & "',"
+            RunLength = TextHeight : FeatureBuffer = FeatureBuffer & "'" & FormatReal(RunLength * Scale) & "',"
+            RunLength = STLEN : FeatureBuffer = FeatureBuffer & "'" & FormatReal(RunLength * Scale) & "',"
 
             If Len(SDTEX) > 1 Then
                 ' Exactly one of these two conditions holds. The first divides by SegmentAdvance -
@@ -302,14 +302,14 @@ SXFHE220:
             If Len(SDTEX) = 1 Or RunLength < 0 Then RunLength = 0
 
         End If
-        FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier(RunLength * Scale) & "',"
+        FeatureBuffer = FeatureBuffer & "'" & FormatReal(RunLength * Scale) & "',"
         ' This brings the angle into 0..360. Example: -30 gives 330. It holds only for angles of
         ' -360 or more.
         Angle = (RotationAngle + 360) Mod 360
-        FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier(Angle) & "',"
+        FeatureBuffer = FeatureBuffer & "'" & FormatReal(Angle) & "',"
         ' Slant goes in 15 degree steps. Vertical text uses the negative value.
         Angle = TEXITA * 15
-        FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier(Angle) & "',"
+        FeatureBuffer = FeatureBuffer & "'" & FormatReal(Angle) & "',"
         ' This gives an anchor code from 1 to 9. Alignment 3 wraps to 0 through Mod. Example: X 0,
         ' Y 0 gives 7, and X 2, Y 1 gives 6.
         ScratchShort = 7 - (SavedAlignY Mod 3) * 3 + SavedAlignX Mod 3
@@ -323,41 +323,41 @@ SXFHE220:
 SXTE110:
         If SavedAlignY = 3 Then
             If Len(SDTEX) > 1 Then
-                DrawX = StartX : FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier((OriginX + DrawX) * Scale) & "',"
-                DrawY = StartY : FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier((YWIDE - OriginY - DrawY) * Scale) & "',"
+                DrawX = StartX : FeatureBuffer = FeatureBuffer & "'" & FormatReal((OriginX + DrawX) * Scale) & "',"
+                DrawY = StartY : FeatureBuffer = FeatureBuffer & "'" & FormatReal((YWIDE - OriginY - DrawY) * Scale) & "',"
                 ' Vertical text writes the two size fields in the opposite order from horizontal
                 ' text.
-                RunLength = STLEN : FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier(RunLength * Scale) & "',"
-                RunLength = TextHeight : FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier(RunLength * Scale) & "',"
+                RunLength = STLEN : FeatureBuffer = FeatureBuffer & "'" & FormatReal(RunLength * Scale) & "',"
+                RunLength = TextHeight : FeatureBuffer = FeatureBuffer & "'" & FormatReal(RunLength * Scale) & "',"
                 RunLength = (STLEN - CharWidth * Len(SDTEX)) / (Len(SDTEX) - 1)
                 If RunLength < 0 Then RunLength = 0
             End If
             If Len(SDTEX) = 1 Then
                 ' A single vertical character is centred along the run. Example: STLEN 10,
                 ' TextHeight 6, COSKAI 1 moves DrawY by 2.
-                DrawX = StartX + (STLEN - TextHeight) * SINKAI / 2 : FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier((OriginX + DrawX) * Scale) & "',"
-                DrawY = StartY + (STLEN - TextHeight) * COSKAI / 2 : FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier((YWIDE - OriginY - DrawY) * Scale) & "',"
-                RunLength = TextHeight : FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier(RunLength * Scale) & "',"
-                RunLength = TextHeight : FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier(RunLength * Scale) & "',"
+                DrawX = StartX + (STLEN - TextHeight) * SINKAI / 2 : FeatureBuffer = FeatureBuffer & "'" & FormatReal((OriginX + DrawX) * Scale) & "',"
+                DrawY = StartY + (STLEN - TextHeight) * COSKAI / 2 : FeatureBuffer = FeatureBuffer & "'" & FormatReal((YWIDE - OriginY - DrawY) * Scale) & "',"
+                RunLength = TextHeight : FeatureBuffer = FeatureBuffer & "'" & FormatReal(RunLength * Scale) & "',"
+                RunLength = TextHeight : FeatureBuffer = FeatureBuffer & "'" & FormatReal(RunLength * Scale) & "',"
                 RunLength = 0
             End If
         End If
         If SavedAlignY <> 3 Then
-            DrawX = StartX : FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier((OriginX + DrawX) * Scale) & "',"
-            DrawY = StartY : FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier((YWIDE - OriginY - DrawY) * Scale) & "',"
-            RunLength = STLEN : FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier(RunLength * Scale) & "',"
-            RunLength = TextHeight : FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier(RunLength * Scale) & "',"
+            DrawX = StartX : FeatureBuffer = FeatureBuffer & "'" & FormatReal((OriginX + DrawX) * Scale) & "',"
+            DrawY = StartY : FeatureBuffer = FeatureBuffer & "'" & FormatReal((YWIDE - OriginY - DrawY) * Scale) & "',"
+            RunLength = STLEN : FeatureBuffer = FeatureBuffer & "'" & FormatReal(RunLength * Scale) & "',"
+            RunLength = TextHeight : FeatureBuffer = FeatureBuffer & "'" & FormatReal(RunLength * Scale) & "',"
             If Len(SDTEX) > 1 Then
                 RunLength = (STLEN - TextHeight * FitFactor * SegmentAdvance) / (Len(SDTEX) - 1)
                 If RunLength < 0 Then RunLength = 0
             End If
             If Len(SDTEX) = 1 Or RunLength < 0 Then RunLength = 0
         End If
-        FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier(RunLength * Scale) & "',"
+        FeatureBuffer = FeatureBuffer & "'" & FormatReal(RunLength * Scale) & "',"
         Angle = (RotationAngle + 360) Mod 360
-        FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier(Angle) & "',"
+        FeatureBuffer = FeatureBuffer & "'" & FormatReal(Angle) & "',"
         Angle = TEXITA * -15
-        FeatureBuffer = FeatureBuffer & "'" & FormatMultiplier(Angle) & "',"
+        FeatureBuffer = FeatureBuffer & "'" & FormatReal(Angle) & "',"
         ScratchShort = 7 - (SavedAlignY Mod 3) * 3 + SavedAlignX Mod 3
         FeatureBuffer = FeatureBuffer & FormatQuotedInteger(ScratchShort) & ","
         ScratchShort = TATE + 1
