@@ -281,7 +281,7 @@ Partial Friend Class TextLayoutForm
         LineWriteMode = 0
         _entityType = "TEXT"
         _dxfLineStyle = "CONTINUOUS"
-        LineCapState = DxfColorCodes(LineWriteMode)
+        DxfColor = DxfColorCodes(LineWriteMode)
         WriteDxfEntityHeader()
         If TATE = 1 And PlacementRow = 5 Then PlacementRow = 0
         ' The insertion point is derived from the alignment point: with DxEndX 100 and CellOffsetX
@@ -381,7 +381,7 @@ A400:
         LineWriteMode = 0
         _entityType = "TEXT"
         _dxfLineStyle = "CONTINUOUS"
-        LineCapState = DxfColorCodes(LineWriteMode)
+        DxfColor = DxfColorCodes(LineWriteMode)
         WriteDxfEntityHeader()
         If TATE = 0 Then
             GroupCode = 10

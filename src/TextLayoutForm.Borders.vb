@@ -224,7 +224,7 @@ Routine:
     Private Sub GOSUBLINEOUTKEI()
         If DxfOutputEnabled = 1 Then
             _dxfLayer = LayerNames(OUTLY)
-            _dxfLineStyle = DxfLineStyles(DxfLineStyleCodes(LineWriteMode)) : LineCapState = DxfColorCodes(ColourCount)
+            _dxfLineStyle = DxfLineStyles(DxfLineStyleCodes(LineWriteMode)) : DxfColor = DxfColorCodes(ColourCount)
             GOSUBDXLINE()
         End If
         If SxfOutputEnabled = 1 Then GOSUBSXLINE()

@@ -4,8 +4,8 @@ Partial Friend Class TextLayoutForm
 	Private Sub GOSUBPOLYOUT()
 		' RENKA 1 writes one polyline. Otherwise each nonzero segment becomes a separate line.
 		If RENKA = 1 Then
-			' LineCapState holds the colour code set by the last entity header written.
-			If DxfOutputEnabled = 1 And LineCapState > -1 Then GOSUBDXPOLY()
+			' DxfColor holds the colour code set by the last entity header written.
+			If DxfOutputEnabled = 1 And DxfColor > -1 Then GOSUBDXPOLY()
 			If SxfOutputEnabled = 1 Then GOSUBSXPOLY()
 		Else
 			' Closing copies the first point into slot PointCount, so the arrays need PointCount +
@@ -443,8 +443,8 @@ WriteFeature:
 		' The line style is found through DxfLineStyleCodes by LineWriteMode, so both arrays must
 		' cover those indexes.
 		_dxfLineStyle = DxfLineStyles(DxfLineStyleCodes(LineWriteMode))
-		' Sets LineCapState as a side effect, which GOSUBPOLYOUT reads later.
-		LineCapState = DxfColorCodes(ColourCount)
+		' Sets DxfColor as a side effect, which GOSUBPOLYOUT reads later.
+		DxfColor = DxfColorCodes(ColourCount)
 		GroupCode = 0
 		WriteGroupString(GroupCode, _entityType)
 		If Acad2000Flag = 1 Then
@@ -462,7 +462,7 @@ WriteFeature:
 			WriteGroupString(GroupCode, _dxfLineStyle)
 		End If
 		GroupCode = 62
-		WriteGroupInteger(GroupCode, LineCapState)
+		WriteGroupInteger(GroupCode, DxfColor)
 		' TEXT gets no lineweight group 370.
 		If Acad2000Flag = 1 And _entityType <> "TEXT" Then
 			GroupCode = 370

@@ -3,7 +3,7 @@ Partial Friend Class TextLayoutForm
 
     Private Sub OBJBUN()
         PointCount = 0
-        If LineWeightIndex = 0 And NURILC = 0 Then LineCapState = -1
+        If LineWeightIndex = 0 And NURILC = 0 Then DxfColor = -1
         '環境依存　角度を数値に直す
         SinRotation = Math.Sin((360 - _rotation) * Math.PI / 180.0)
         CosRotation = Math.Cos((360 - _rotation) * Math.PI / 180.0)
@@ -139,9 +139,9 @@ FREEFO2:
             ' An open outline gets a second, closed pass that only fills, with no line weight and
             ' cap -1.
             _closedFlag = 1 : NURIC = NURILC : PointCount = PointCount + 1 : PointsX(PointCount) = PointsX(0) : PointsY(PointCount) = PointsY(0)
-            SavedLineCap = LineCapState : LineCapState = -1 : LineWeightIndex = 0
+            SavedDxfColor = DxfColor : DxfColor = -1 : LineWeightIndex = 0
             GOSUBPOLY2()
-            LineCapState = SavedLineCap : _closedFlag = 0 : NURIC = 0
+            DxfColor = SavedDxfColor : _closedFlag = 0 : NURIC = 0
         End If
         LineWeightIndex = SavedSegmentWeight : DxWeight = SavedDxWeight
 
@@ -210,9 +210,9 @@ MSHITAX:
         GOSUBPOLY2()
         If NURILC > 0 And NURISW > 0 And PointCount > 2 Then '端点結合無し
             _closedFlag = 1 : NURIC = NURILC : PointCount = PointCount + 1 : PointsX(PointCount) = PointsX(0) : PointsY(PointCount) = PointsY(0)
-            SavedLineCap = LineCapState : LineCapState = -1 : LineWeightIndex = 0
+            SavedDxfColor = DxfColor : DxfColor = -1 : LineWeightIndex = 0
             GOSUBPOLY2()
-            LineCapState = SavedLineCap : _closedFlag = 0 : NURIC = 0
+            DxfColor = SavedDxfColor : _closedFlag = 0 : NURIC = 0
         End If
         LineWeightIndex = SavedSegmentWeight : DxWeight = SavedDxWeight
 

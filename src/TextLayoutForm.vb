@@ -330,7 +330,7 @@ Partial Class TextLayoutForm
     Private SXLCQ1 As Short
     Private ColourCount As Short
     Private NURILC As Short
-    Private LineCapState As Short
+    Private DxfColor As Short
     Private DxfColorCodes(256) As Short
     Private StyleNames(20) As String
     Private SxfLineStyleCodes(8) As Short
@@ -433,7 +433,7 @@ Partial Class TextLayoutForm
     Private SegmentTypes(1000) As Short
     Private OutputCoords(1000, 1) As Single
     Private SavedSegmentWeight As Short
-    Private SavedLineCap As Short
+    Private SavedDxfColor As Short
     Private FURIS(200) As String
     Private FURINO(1, 200) As Short
     Private FURIXY(3, 400) As Single
