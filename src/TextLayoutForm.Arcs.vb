@@ -45,9 +45,9 @@ Partial Friend Class TextLayoutForm
 			If _arcSweep < 0 Then _arcSweep = _arcSweep + 360
 			
 			' Each axis extreme the arc passes sets that side of the box to ±1. It also adds one
-			' to ArcScaleX (left and right) or ARCSY (bottom and top), so both counts range from 0
+			' to ARCSX (left and right) or ARCSY (bottom and top), so both counts range from 0
 			' to 2.
-			ArcScaleX = 0
+			ARCSX = 0
 			ARCSY = 0
 			If (_arcStartAngle > 0 And _arcStartAngle + _arcSweep >= 270) Or (_arcStartAngle <= - 90 And _arcStartAngle + _arcSweep >= - 90) Or (_arcStartAngle < 0 And _arcStartAngle >= - 90 And _arcStartAngle + _arcSweep >= 270) Then
 				BoxBottom = - 1
@@ -55,7 +55,7 @@ Partial Friend Class TextLayoutForm
 			End If
 			If (_arcStartAngle >= 0 And _arcEndAngle <= 0) Or (_arcStartAngle <= 0 And _arcEndAngle <= 0 And _arcStartAngle > _arcEndAngle) Or (_arcStartAngle >= 0 And _arcEndAngle >= 0 And _arcStartAngle > _arcEndAngle) Then
 				BoxLeft = - 1
-				ArcScaleX = ArcScaleX + 1
+				ARCSX = ARCSX + 1
 			End If
 			If (_arcStartAngle >= 0 And _arcStartAngle <= 90 And _arcStartAngle + _arcSweep >= 90) Or (_arcStartAngle >= 90 And _arcStartAngle + _arcSweep >= 450) Or (_arcStartAngle <= 0 And _arcStartAngle + _arcSweep >= 90) Then
 				BoxTop = 1
@@ -63,7 +63,7 @@ Partial Friend Class TextLayoutForm
 			End If
 			If (_arcStartAngle <= 0 And _arcEndAngle >= 0) Or (_arcStartAngle <= 0 And _arcEndAngle <= 0 And _arcStartAngle > _arcEndAngle) Or (_arcStartAngle >= 0 And _arcEndAngle >= 0 And _arcStartAngle > _arcEndAngle) Then
 				BoxRight = 1
-				ArcScaleX = ArcScaleX + 1
+				ARCSX = ARCSX + 1
 			End If
 			GOSUBEL2007()
 			Exit Sub
@@ -92,7 +92,7 @@ Partial Friend Class TextLayoutForm
 			BoxTop = CharAdvance
 		End If
 		
-		ArcScaleX = 0
+		ARCSX = 0
 		ARCSY = 0
 		If (_arcStartAngle <= 90 And _arcEndAngle <= 90 And _arcEndAngle > _arcStartAngle) Or (90 <= _arcStartAngle And (_arcEndAngle <= 90 Or _arcStartAngle < _arcEndAngle)) Then
 			BoxBottom = - 1
@@ -100,7 +100,7 @@ Partial Friend Class TextLayoutForm
 		End If
 		If (_arcStartAngle <= 180 And _arcEndAngle <= 180 And _arcEndAngle > _arcStartAngle) Or (180 <= _arcStartAngle And (_arcEndAngle <= 180 Or _arcStartAngle < _arcEndAngle)) Then
 			BoxLeft = - 1
-			ArcScaleX = ArcScaleX + 1
+			ARCSX = ARCSX + 1
 		End If
 		If (_arcStartAngle <= 270 And _arcEndAngle <= 270 And _arcEndAngle > _arcStartAngle) Or (270 <= _arcStartAngle And (_arcEndAngle <= 270 Or _arcStartAngle < _arcEndAngle)) Then
 			BoxTop = 1
@@ -108,7 +108,7 @@ Partial Friend Class TextLayoutForm
 		End If
 		If _arcStartAngle = 0 Or _arcEndAngle = 0 Or _arcStartAngle < _arcEndAngle Then
 			BoxRight = 1
-			ArcScaleX = ArcScaleX + 1
+			ARCSX = ARCSX + 1
 		End If
 		GOSUBEL2007()
 	End Sub
@@ -133,7 +133,7 @@ Partial Friend Class TextLayoutForm
 		' quadrant of the start angle. The radius is the shape size divided by the farthest
 		' coordinate reached; for example, a farthest x of 0.5 makes the x radius twice the shape
 		' width.
-		If ArcScaleX = 0 And ARCSY = 0 Then
+		If ARCSX = 0 And ARCSY = 0 Then
 			If _arcStartAngle < 90 Then
 				ShapeX1 = 0
 				ShapeY1 = 1
@@ -164,14 +164,14 @@ Partial Friend Class TextLayoutForm
 			' One x extreme lies on the arc. The x radius equals the shape width, with the centre
 			' on the opposite edge. For example, BoxBottom -0.5 and BoxTop 1 put the centre a
 			' third of the way down, with a y radius of two thirds of the height.
-			If ArcScaleX = 1 And ARCSY = 0 Then
+			If ARCSX = 1 And ARCSY = 0 Then
 				If BoxLeft = - 1 Then ShapeX1 = 1
 				If BoxRight = 1 Then ShapeX1 = 0
 				ShapeY1 = - BoxBottom / (BoxTop - BoxBottom)
 				ShapeX2 = 1
 				ShapeY2 = 1 / (BoxTop - BoxBottom)
 			Else
-				If ArcScaleX = 0 And ARCSY = 1 Then
+				If ARCSX = 0 And ARCSY = 1 Then
 					If BoxBottom = - 1 Then ShapeY1 = 1
 					If BoxTop = 1 Then ShapeY1 = 0
 					ShapeX1 = - BoxLeft / (BoxRight - BoxLeft)
@@ -180,19 +180,19 @@ Partial Friend Class TextLayoutForm
 				Else
 					' All four extremes lie on the arc: a full ellipse centred in the box, with
 					' half the width and half the height as radii.
-					If ArcScaleX = 2 And ARCSY = 2 Then 'amida
+					If ARCSX = 2 And ARCSY = 2 Then 'amida
 						ShapeX1 = 0.5!
 						ShapeY1 = 0.5!
 						ShapeX2 = 0.5!
 						ShapeY2 = 0.5!
 					Else
-						If ArcScaleX = 2 And ARCSY = 1 Then 'tate
+						If ARCSX = 2 And ARCSY = 1 Then 'tate
 							ShapeX1 = 0.5!
 							ShapeX2 = 0.5!
 							ShapeY1 = - BoxBottom / (BoxTop - BoxBottom)
 							ShapeY2 = 1 / (BoxTop - BoxBottom)
 						Else
-							If ArcScaleX = 1 And ARCSY = 2 Then 'yoko
+							If ARCSX = 1 And ARCSY = 2 Then 'yoko
 								ShapeY1 = 0.5!
 								ShapeY2 = 0.5!
 								ShapeX1 = - BoxLeft / (BoxRight - BoxLeft)
@@ -200,7 +200,7 @@ Partial Friend Class TextLayoutForm
 							Else
 								' One extreme on each axis: the centre is one radius in from the
 								' edge that holds the extreme.
-								If ArcScaleX = 1 And ARCSY = 1 Then 'ireko
+								If ARCSX = 1 And ARCSY = 1 Then 'ireko
 									ShapeX2 = 1 / (BoxRight - BoxLeft)
 									ShapeY2 = 1 / (BoxTop - BoxBottom)
 									If BoxLeft = - 1 Then ShapeX1 = ShapeX2 Else ShapeX1 = 1 - ShapeX2
@@ -222,7 +222,7 @@ Partial Friend Class TextLayoutForm
 		' outside 0.9 to 1.1. Each end point is moved to atan(|tan(angle)| * ratio) and keeps the
 		' signs of the original angle. For example, 45° with ratio 2 gives about 63.4°. The centre
 		' and radius fractions below are then redone from these points.
-		If _excelVersion >= 12 And ArcScaleX + ARCSY < 4 And (CharAdvance < 0.9 Or 1.1 < CharAdvance) Then 'special ellipse
+		If _excelVersion >= 12 And ARCSX + ARCSY < 4 And (CharAdvance < 0.9 Or 1.1 < CharAdvance) Then 'special ellipse
 			_scratchOne = Math.Abs(Math.Tan(_arcStartAngle * Math.PI / 180.0#))
 			_scratchTwo = Math.Atan(_scratchOne * CharAdvance)
 			_adjStartPointX = Math.Abs(Math.Cos(_scratchTwo)) * System.Math.Sign(Math.Cos(_arcStartAngle / 180.0! * Math.PI))
@@ -245,33 +245,33 @@ Partial Friend Class TextLayoutForm
 			If BoxBottom = - 1 Then _adjStartPointY = - 1
 			If BoxRight = 1 Then _adjEndPointX = 1
 			If BoxTop = 1 Then _adjEndPointY = 1
-			If ArcScaleX = 1 And ARCSY = 0 Then
+			If ARCSX = 1 And ARCSY = 0 Then
 				If BoxLeft = - 1 Then ShapeX1 = 1
 				If BoxRight = 1 Then ShapeX1 = 0
 				ShapeY1 = - _adjStartPointY / (_adjEndPointY - _adjStartPointY)
 				ShapeX2 = 1
 				ShapeY2 = 1 / (_adjEndPointY - _adjStartPointY)
 			Else
-				If ArcScaleX = 0 And ARCSY = 1 Then
+				If ARCSX = 0 And ARCSY = 1 Then
 					If BoxBottom = - 1 Then ShapeY1 = 1
 					If BoxTop = 1 Then ShapeY1 = 0
 					ShapeX1 = - _adjStartPointX / (_adjEndPointX - _adjStartPointX)
 					ShapeY2 = 1
 					ShapeX2 = 1 / (_adjEndPointX - _adjStartPointX)
 				Else
-					If ArcScaleX = 2 And ARCSY = 1 Then 'tate
+					If ARCSX = 2 And ARCSY = 1 Then 'tate
 						ShapeX1 = 0.5!
 						ShapeX2 = 0.5!
 						ShapeY1 = - _adjStartPointY / (_adjEndPointY - _adjStartPointY)
 						ShapeY2 = 1 / (_adjEndPointY - _adjStartPointY)
 					Else
-						If ArcScaleX = 1 And ARCSY = 2 Then 'yoko
+						If ARCSX = 1 And ARCSY = 2 Then 'yoko
 							ShapeY1 = 0.5!
 							ShapeY2 = 0.5!
 							ShapeX1 = - _adjStartPointX / (_adjEndPointX - _adjStartPointX)
 							ShapeX2 = 1 / (_adjEndPointX - _adjStartPointX)
 						Else
-							If ArcScaleX = 1 And ARCSY = 1 Then 'ireko
+							If ARCSX = 1 And ARCSY = 1 Then 'ireko
 								ShapeX2 = 1 / (_adjEndPointX - _adjStartPointX)
 								ShapeY2 = 1 / (_adjEndPointY - _adjStartPointY)
 								If BoxLeft = - 1 Then ShapeX1 = ShapeX2 Else ShapeX1 = 1 - ShapeX2

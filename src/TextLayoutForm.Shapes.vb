@@ -328,7 +328,7 @@ Nono:
     End Sub
     Private Sub GOSUBELARC2007()
         _arcStartAngle = 90 : _arcEndAngle = 0
-        ArcScaleX = 2 : ARCSY = 2
+        ARCSX = 2 : ARCSY = 2
         GOSUBEL2007()
     End Sub
 

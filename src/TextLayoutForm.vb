@@ -366,7 +366,7 @@ Partial Class TextLayoutForm
     Private ARCRX As Single
     Private RotationAngle As Single
     Private KAIM As Single
-    Private ArcScaleX As Short
+    Private ARCSX As Short
     Private ARCSY As Short
     Private CurrentFont As String
     Private LineBuffer As String
