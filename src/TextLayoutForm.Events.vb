@@ -395,11 +395,11 @@ LABEL011:
         If _warningText = "" Then
         Else
             _warningText = _warningText & "が上書きされます!!"
-            ' OK returns 1; any other answer skips the conversion and ends the program.
+            ' Any answer but OK skips the conversion and ends the program.
             KEISW = MsgBox(_warningText, MsgBoxStyle.Critical + MsgBoxStyle.OkCancel + MsgBoxStyle.Question)
             _warningText = ""
 
-            If KEISW <> 1 Then
+            If KEISW <> vbOK Then
 
                 GoTo LABEL019
 
@@ -472,9 +472,8 @@ LABEL018:
         End If
 
 
-        ' 6 is the Yes answer, which deletes the temporary files and ends; No keeps the form and
-        ' Excel open.
-        If _progressCounter = 0 Or _listIndex = 6 Then
+        ' Yes deletes the temporary files and ends; No keeps the form and Excel open.
+        If _progressCounter = 0 Or _listIndex = vbYes Then
 
             ' As at LABEL017, a temporary file that was never written does not stop the cleanup.
             On Error Resume Next
