@@ -42,8 +42,8 @@ Partial Friend Class TextLayoutForm
 		STANFONT = CStr(xlApp.StandardFont)
 		STANFONTSIZE = CSng(xlApp.StandardFontSize)
 		' File numbers 2 and 3 are fixed, and the output steps below write to these numbers.
-		If DxfOutputEnabled = 1 Then Call FileOpen(2, RDIR & DxfTempPath, 2) 'データの読み込み
-		If SxfOutputEnabled = 1 Then Call FileOpen(3, RDIR & SxfTempPath, 2)
+		If DxfOutputEnabled = 1 Then Call FileOpen(2, RDIR & DxfTempPath, OpenMode.Output) 'データの読み込み
+		If SxfOutputEnabled = 1 Then Call FileOpen(3, RDIR & SxfTempPath, OpenMode.Output)
 		'
 		'幅　SXF設定
 		'
