@@ -95,7 +95,7 @@ Partial Friend Class TextLayoutForm
 			xlApp.Quit()
 			CANCELMEMO = 1
 		ElseIf JobCount > JOBG Then
-			ProgressMarks = New String(Chr(73), JobCount)
+			ProgressMarks = New String("I"c, JobCount)
 			Text4.Text = ProgressMarks
 			JOBG = JobCount
 		End If
