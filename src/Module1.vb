@@ -62,7 +62,7 @@ A1:
     ''' Opens file number 2, which the writers below use and DXCOPY closes. The header ends inside
     ''' an open LTYPE table with a count of 6, so line type entries must come next.
     ''' </summary>
-    Sub WriteDxfHeader(ByRef RDIR As String, ByRef WORKFILE As String, ByRef SHNAME As String, ByRef SC As Single, ByRef XWIDE As Short, ByRef YWIDE As Short)
+    Sub WriteR12Header(ByRef RDIR As String, ByRef WORKFILE As String, ByRef SHNAME As String, ByRef SC As Single, ByRef XWIDE As Short, ByRef YWIDE As Short)
 
         FileOpen(2, RDIR & WORKFILE & SHNAME & ".dxf", OpenMode.Output)
         PrintLine(2, 0)

@@ -178,7 +178,7 @@ Dos4:
 		Else
 			CurrentLine = DXFON(6)
 			CharAdvance = DXFONT(3)
-			Module1.WriteDxfHeader(RDIR, WORKFILE, SHNAME, Scale, XWIDE, YWIDE)
+			WriteR12Header(RDIR, WORKFILE, SHNAME, Scale, XWIDE, YWIDE)
 			For CurrentIndex = 1 To 8
 				WriteLinetypeTable(CurrentIndex, DxfLineStyles(CurrentIndex), DxfLineNames(CurrentIndex))
 			Next 

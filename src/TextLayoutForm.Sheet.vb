@@ -13,7 +13,7 @@ Partial Friend Class TextLayoutForm
 		'初期化
 		'
 		LayerCount = 0
-		DrawingCount = 0
+		SxfRecordId = 0
 		CELLNURIN = 0
 		FontCount = 0
 		INGI = 0 'index

@@ -229,8 +229,8 @@ SXFHE220:
 
         ' Record ids go up in steps of 10. Str puts a leading space in front of a non-negative
         ' number, and that space is replaced by "#". Example: 20 becomes " 30", written as "#30".
-        DrawingCount = DrawingCount + 10
-        CurrentLine = Str(DrawingCount)
+        SxfRecordId = SxfRecordId + 10
+        CurrentLine = Str(SxfRecordId)
         Mid(CurrentLine, 1, 1) = "#"
         PrintLine(3, CurrentLine & " = " & GMAIN)
         PrintLine(3, "SXF*/")

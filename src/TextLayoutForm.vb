@@ -373,7 +373,7 @@ Partial Class TextLayoutForm
     Private GMAIN As String
     Private FeatureBuffer As String
     Private CodeText As String
-    Private DrawingCount As Integer
+    Private SxfRecordId As Integer
     Private KEISENSW As Short 'CADの線種を使用[1]しない[0]
     Private FigureFlag As Short 'CADの図形をそのまま読込[1] 図面枠の内側のみ[0]
     Private SavedValue As Short
