@@ -311,7 +311,7 @@ Bottom:
     ''' Snaps a weight to the listed values: 8 to 11 become 13, and 170 and up become 200. Zero and
     ''' negative values become 5. SEI is ByRef, so the caller's variable changes too.
     ''' </summary>
-    Sub WriteRoundedInteger(ByRef G As Short, ByRef SEI As Short)
+    Sub WriteLineweight(ByRef G As Short, ByRef SEI As Short)
 
         If SEI < 8 Then
             SEI = 5

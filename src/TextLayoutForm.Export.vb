@@ -466,7 +466,7 @@ WriteFeature:
 		' TEXT gets no lineweight group 370.
 		If Acad2000Flag = 1 And _entityType <> "TEXT" Then
 			GroupCode = 370
-			WriteRoundedInteger(GroupCode, DxWeight)
+			WriteLineweight(GroupCode, DxWeight)
 		End If
 		GOSUBA2000ACDB()
 	End Sub
